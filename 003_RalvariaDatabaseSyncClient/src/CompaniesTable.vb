@@ -3,7 +3,7 @@ Public Class CompaniesTable
 
     <DBTypeString()> Public name As String
     ''' <summary>
-    ''' No iDefault is given, so this BIT column gets no NOT NULL clause.
+    ''' No bDefault is given, so this BIT column gets no NOT NULL clause.
     ''' </summary>
     <DBTypeBoolean()> Public can_issue_to As Boolean
 

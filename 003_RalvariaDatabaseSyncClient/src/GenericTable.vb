@@ -73,10 +73,10 @@ Public MustInherit Class GenericTable
                     ' Matched by type name; a marker not listed below adds no column.
                     Select Case cAttrib.Constructor.DeclaringType.Name
                         Case "DBTypeBoolean"
-                            ' The default comes from a named argument called iDefault; when one is
+                            ' The default comes from a named argument called bDefault; when one is
                             ' present, the column also gets NOT NULL.
-                            Dim sDefaultValue As String = GetAttValue(cAttrib, "iDefault")
-                            If Not String.IsNullOrEmpty(sDefaultValue) Then sDefaultValue = " NOT NULL DEFAULT " & sDefaultValue
+                            Dim sDefaultValue As String = GetAttValue(cAttrib, "bDefault")
+                            If Not String.IsNullOrEmpty(sDefaultValue) Then sDefaultValue = " NOT NULL DEFAULT " & If(CBool(sDefaultValue), 1, 0)
                             sFieldList &= "[" & fi.Name & "]" & " " & "BIT" & sDefaultValue & ", "
 
                         Case "DBTypeDateTime"

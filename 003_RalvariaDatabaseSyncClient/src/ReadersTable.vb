@@ -16,7 +16,7 @@ Public Class ReadersTable
     ''' </summary>
     <DBTypeString()> Public guid As String
     ''' <summary>
-    ''' No iDefault is given, so this BIT column gets no NOT NULL clause.
+    ''' No bDefault is given, so this BIT column gets no NOT NULL clause.
     ''' </summary>
     <DBTypeBoolean()> Public created_locally As Boolean
     <DBTypeInteger()> Public profile_id As Integer

@@ -42,7 +42,7 @@ Public Class UsersLastZoneTable
     <DBTypeBoolean()> Public created_locally As Boolean
 
     ''' <summary>
-    ''' created_locally has no iDefault, so its BIT column gets no NOT NULL or DEFAULT clause.
+    ''' created_locally has no bDefault, so its BIT column gets no NOT NULL or DEFAULT clause.
     ''' </summary>
     Public Overrides Function getTableName() As String
         Return "users_last_zone"

@@ -438,7 +438,7 @@ Public Class cServerSync
                     m_db.ExecuteNonQuery("DELETE FROM " & sList & " where created_locally = 1", sErr, DBConn, dbTransaction)
                 End If
 
-                Dim bListEmply = m_db.ExecuteScalarQuery("Select COUNT(id) from " & sList & " LIMIT 1", sErr, DBConn, dbTransaction, "") <= 0
+                Dim bListEmply = m_db.ExecuteScalarQuery("Select COUNT(id) from " & sList & " LIMIT 1", "", DBConn, dbTransaction, sErr) <= 0
 
                 Dim bDeleteBeforeUpdate As Hashtable = Nothing
                 If sList = "users" Or sList = "items" Or sList = "catalog_items" Or sList = "maps" Then

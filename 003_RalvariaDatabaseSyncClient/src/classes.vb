@@ -14,12 +14,14 @@ End Class
 'int in the db
 Public Class DBTypeBoolean
     Inherits Attribute
+    Public Property bDefault As Boolean
 End Class
 
 'a string - can be entered as "char(100)" in the table constructor
 'text in the db
 Public Class DBTypeString
     Inherits Attribute
+    Public Property iSize As Integer
 End Class
 
 'multi-type 
@@ -53,4 +55,22 @@ End Class
 <AttributeUsage(AttributeTargets.Field, AllowMultiple:=False)>
 Public Class DBTypeImage
     Inherits Attribute
+End Class
+
+'a date and time
+'datetime2 in the db
+Public Class DBTypeDateTime
+    Inherits Attribute
+End Class
+
+'the table's key; GenericTable writes the id column itself
+Public Class DBTypePrimaryKey
+    Inherits Attribute
+End Class
+
+'the version of a table's definition; a higher one makes cSyncDB rebuild the table
+<AttributeUsage(AttributeTargets.Class)>
+Public Class DBTableVersion
+    Inherits Attribute
+    Public Property iTableVersion As Integer
 End Class

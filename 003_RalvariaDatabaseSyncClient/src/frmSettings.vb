@@ -315,20 +315,17 @@ Public Class frmSettings
         If txtUsername.Text = "" Then
             writeToLog("Username Required")
             txtUsername.Focus()
-            ConnectToServer = False
-            Exit Function
+            Return False
         End If
         If txtPassword.Text = "" Then
             writeToLog("Password Required")
             txtPassword.Focus()
-            ConnectToServer = False
-            Exit Function
+            Return False
         End If
         If txtClientName.Text = "" Then
             writeToLog("Client Name Required")
             txtClientName.Focus()
-            ConnectToServer = False
-            Exit Function
+            Return False
         End If
 
         ' checkServer must run before GetCredential because it creates g_HttpClient when missing.
@@ -348,7 +345,7 @@ Public Class frmSettings
                 bServerCheck = True
             End If
         End If
-        ConnectToServer = bServerCheck
+        Return bServerCheck
     End Function
     Public Async Function GetCredential(sLogin As String, sPass As String, sReaderName As String, sGUID As String) As Task(Of String)
         Dim sResponse As String = ""
@@ -391,7 +388,7 @@ Public Class frmSettings
             sResponse = "Failed to get Credential: " & ex.Message
         End Try
 
-        GetCredential = sResponse
+        Return sResponse
     End Function
 
     Public Async Function checkServer() As Task(Of Boolean)
@@ -418,7 +415,7 @@ Public Class frmSettings
             bOK = True
             writeToLog("Cannot connect to server but no error found")
         End If
-        checkServer = bOK
+        Return bOK
     End Function
 
 End Class
