@@ -191,7 +191,7 @@ namespace XPressEntry
             return functionReturnValue;
         }
 
-        private object FixMethodName(string sName)
+        private string FixMethodName(string sName)
         {
             return sName.Replace("get_", "").Replace("set_", "");
         }

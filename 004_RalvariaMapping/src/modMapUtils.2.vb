@@ -15,7 +15,7 @@ Public Module modMapUtils
     Public ReadOnly m_mapRefPointColors As Color() = New Color() {Color.Red, Color.Green, Color.Blue}
     Public m_sImageFilter As String = "All Image Formats (*.png;*.bmp;*.jpg;*.jpeg;*.gif;*.tif)|*.png;*.bmp;*.jpg;*.jpeg;*.gif;*.tif|Bitmaps (*.bmp)|*.bmp|GIFs (*.gif)|*.gif|JPEGs (*.jpg)|*.jpg;*.jpeg|TIFs (*.tif)|*.tif"
 
-    Public Function getGeoCoordinateFromMapPoint(targetPoint As PointF, ref1 As ReferencePoint, ref2 As ReferencePoint, ref3 As ReferencePoint) As Models.GeoCoordinate
+    Public Function getGeoCoordinateFromMapPoint(targetPoint As PointF, ref1 As ReferencePoint, ref2 As ReferencePoint, ref3 As ReferencePoint) As GeoCoordinate
         Dim mapLatLong = getTransformFromRefPoints(ref1, ref2, ref3)
         Return ApplyAffineTransform(mapLatLong, targetPoint)
     End Function
@@ -157,7 +157,7 @@ Public Module modMapUtils
     Public Function DrawDeMusterButton(ByVal pb As PictureBox, ByVal point As PointF, ByVal rectWidth As Integer, ByVal rectHeight As Integer) As RectangleF
         Using g As Graphics = Graphics.FromImage(pb.Image)
             Dim rect As New RectangleF(point.X, point.Y, rectWidth, rectHeight)
-            Dim img As Image = Nothing
+            Dim img As Image = My.Resources.demuster
 
             Dim imgAspectRatio As Single = img.Width / img.Height
 

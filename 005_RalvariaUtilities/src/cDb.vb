@@ -136,14 +136,14 @@ Namespace Ralvaria.Utilities
             Return GetDataTableBySQL(sSQL, conn, trans, sErr)?.Rows
         End Function
 
-        ''' <summary>The number of rows changed, or -1 with sErr set.</summary>
+        ''' <summary>The number of rows changed (0 for a statement that changes none), or -1 with sErr set.</summary>
         Public Function ExecuteNonQuery(sSQL As String, ByRef sErr As String, conn As DbConnection, trans As DbTransaction) As Integer
             Try
                 sSQL = PrepareSQL(sSQL)
                 If String.IsNullOrWhiteSpace(sSQL) Then Return 0
                 Return Run(conn, Function(c)
                                      Using cmd = NewDbCommand(sSQL, c, trans)
-                                         Return cmd.ExecuteNonQuery()
+                                         Return Math.Max(cmd.ExecuteNonQuery(), 0)
                                      End Using
                                  End Function)
             Catch ex As Exception

@@ -1,0 +1,20 @@
+using System.Collections.Generic;
+using Ralvaria.Models;
+
+namespace XPressEntry
+{
+    // The XPressEntry server's data, as the map view window reads it when it is given an API
+    // instead of a database. Nothing in this project implements it. sErr carries the error text.
+    public interface IXPressEntryAPI
+    {
+        // Fills m.query_result_value from m.query_sql.
+        bool GetMapViewSummary(ref MapViewSummaryData m, ref string sErr);
+
+        List<MapViewSummaryData> GetMapViewSummaries(int iMapViewID, ref string sErr);
+
+        // sWhere is a SQL condition ("" for all); sOrderBy the " ORDER BY ..." text or "".
+        List<BaseData> FindDataObjects(modXPEModelDataTypes.ApplicationDataTypes eType, string sWhere, int iOffset, int iLimit, string sOrderBy, ref string sErr);
+
+        BaseData GetDataObject(modXPEModelDataTypes.ApplicationDataTypes eType, int iID, ref string sErr);
+    }
+}
