@@ -1253,7 +1253,7 @@ Public Class cServerSync
 
 
             If Directory.Exists(sTempDir) Then
-                Dim deleteProcess As New System.Diagnostics.ProcessStartInfo("cmd.exe", "/c rmdir /s /q " & Chr(34) & sTempDir & Chr(34))
+                Dim deleteProcess As New System.Diagnostics.ProcessStartInfo("cmd.exe", "/c rmdir /s /q " & Chr(34) & sTempDir.TrimEnd("\"c) & Chr(34))
                 deleteProcess.CreateNoWindow = True
                 deleteProcess.UseShellExecute = False
                 Dim process As System.Diagnostics.Process = System.Diagnostics.Process.Start(deleteProcess)
