@@ -463,9 +463,12 @@ Public Class cServerSync
                     SetTableVersion(sList, sDownloadVersion, m_db, DBConn, dbTransaction)
                     bVersionsUpdated = True
                     bResult = True
+                    If bResult Then
+                        dbTransaction.Commit()
+                    End If
                     If (sList = "reader_profiles") OrElse ((sList = "readers") AndAlso iRecordsChanged > 0) Then
                         If m_iReaderID > 0 Then
-                            Dim bDownloadedProfile As Boolean = LoadReaderProfileFromDB(m_db, m_settings, DBConn, dbTransaction, sErr)
+                            Dim bDownloadedProfile As Boolean = LoadReaderProfileFromDB(m_db, m_settings, Nothing, Nothing, sErr)
                             If m_settings.WebSocketPort < 0 Then
                                 m_settings.WebSocketPort = m_settings.ServerPort
                                 m_settings.SSLWebSocket = m_settings.UseHttps
@@ -477,9 +480,6 @@ Public Class cServerSync
                             End If
                         End If
 
-                    End If
-                    If bResult Then
-                        dbTransaction.Commit()
                     End If
                 Else
                     bVersionsUpdated = False

@@ -36,7 +36,7 @@ Public Module modReaderProfiles
         Dim iVal As Integer = -1
         Dim val As Object = getSettingFromJson(json, sFieldname)
         If (val IsNot Nothing) Then
-            If TypeOf (val) Is Integer Then
+            If TypeOf (val) Is Integer OrElse TypeOf (val) Is Long Then
                 iVal = val
             ElseIf TypeOf (val) Is String Then
                 ' A string that fails to parse sets iVal to 0, not -1, because TryParse resets its

@@ -1,26 +1,5 @@
 Imports System.IO
 
-''' <summary>The caller's part of cSyncDB, as a host program writes it.</summary>
-Public Class TestSyncDB
-    Inherits cSyncDB
-    Public MigrationVersion As Integer = 1
-    Public ReadOnly MigrationsRun As New List(Of Integer)
-
-    Public Sub New(sPath As String)
-        MyBase.New(sPath)
-        m_AllTables.zones.IsEnabled = True
-    End Sub
-
-    Protected Overrides Function GetMigrationVersion() As Integer
-        Return MigrationVersion
-    End Function
-
-    Protected Overrides Function RunMigration(iDbVersion As Integer, ByRef sErr As String) As Boolean
-        MigrationsRun.Add(iDbVersion)
-        Return True
-    End Function
-End Class
-
 Public Class DatabaseTests
     Private ReadOnly m_sDir As String = Path.Combine(Path.GetTempPath(), "dbtests_" & Guid.NewGuid().ToString("N")) & Path.DirectorySeparatorChar
     Private ReadOnly m_sConn As String

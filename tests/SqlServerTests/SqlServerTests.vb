@@ -2,25 +2,6 @@ Imports System.Net
 Imports System.Net.Sockets
 Imports System.Reflection
 
-''' <summary>The caller's part of cSyncDB, as a host program writes it.</summary>
-Public Class TestSyncDB
-    Inherits cSyncDB
-    Public MigrationVersion As Integer = 1
-
-    Public Sub New(sPath As String)
-        MyBase.New(sPath)
-        m_AllTables.zones.IsEnabled = True
-    End Sub
-
-    Protected Overrides Function GetMigrationVersion() As Integer
-        Return MigrationVersion
-    End Function
-
-    Protected Overrides Function RunMigration(iDbVersion As Integer, ByRef sErr As String) As Boolean
-        Return True
-    End Function
-End Class
-
 ''' <summary>The SQL Server jobs of the database dialog and cSyncDB, each against its own SQL Server stand-in.</summary>
 Public Class SqlServerTests
     Implements IDisposable
