@@ -9,6 +9,8 @@
 //                     the fields of cServerSync.alBase64Fields and Binary columns Base64, a row with deleted_at
 //                     set deletes the record. The list's version is the file's last write time in UTC,
 //                     yyyy-MM-dd HH:mm:ss. The file is sent as it is.
+//   <list>_pictures/  files a list's "picture" cells name by their path in the zip ("users_pictures/7.png");
+//                     sent in the zip with the list.
 //   logins.csv        who may set up a reader: header row "badge_no,pass", then one row per login.
 //   readers.csv       also the readers list: /reader_setup/ appends a row (id, name, guid, profile_id = the first
 //                     row of reader_profiles.csv) for a new guid; created as "id,name,guid,profile_id" if missing.
@@ -99,6 +101,8 @@ app.MapPost("/all_lists", async (HttpContext ctx) =>
         {
             count = ReadCsv(file).Rows.Length;
             csvEntries.Add((list + ".csv", File.ReadAllBytes(file)));
+            string pictures = Path.Combine(dataDir, list + "_pictures");
+            if (Directory.Exists(pictures)) zip.AddDirectory(pictures, list + "_pictures");
         }
         headers.Append($"&{list}={version}&{list}_count={count}");
     }

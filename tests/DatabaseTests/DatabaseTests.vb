@@ -39,7 +39,7 @@ Public Class DatabaseTests
         For Each t In db.GetTables(True)
             Assert.Contains(t.getTableName(), names)
         Next
-        Assert.DoesNotContain("users", names)
+        Assert.DoesNotContain("badges", names)
         Assert.Equal("1", CStr(db.GetDb().ExecuteScalarQuery("SELECT value FROM settings WHERE name='db_version'", "", Nothing, Nothing, sErr)))
     End Sub
 

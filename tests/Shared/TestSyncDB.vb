@@ -1,4 +1,4 @@
-''' <summary>The caller's part of cSyncDB, as a host program writes it: the zones list enabled beside the client's own tables.</summary>
+''' <summary>The caller's part of cSyncDB, as a host program writes it: the zones and users lists (with users' pictures) enabled beside the client's own tables.</summary>
 Public Class TestSyncDB
     Inherits cSyncDB
     Public MigrationVersion As Integer = 1
@@ -7,6 +7,8 @@ Public Class TestSyncDB
     Public Sub New(sPath As String)
         MyBase.New(sPath)
         m_AllTables.zones.IsEnabled = True
+        m_AllTables.users.IsEnabled = True
+        m_AllTables.users_pictures.IsEnabled = True
     End Sub
 
     Protected Overrides Function GetMigrationVersion() As Integer

@@ -46,6 +46,7 @@ Public Class SyncTests
         Assert.Equal({1, 2, 3}, z.Keys.OrderBy(Function(i) i))
         Assert.Equal("Gate, North", z(1)("name"))
         Assert.Equal("[[1,2]]", z(1)("polygon_json"))
+        Assert.Equal({1, 2, 3}, CType(Scalar(m_client.Db.GetDb(), "SELECT picture FROM users_pictures WHERE user_id = 7"), Byte()))
 
         Dim iSeen As Integer = m_client.Updates.Count
         m_server.WriteList("zones", "id,name,polygon_json,map_id,deleted_at", "2,Yard East,,4,", "3,Dock,,4,2024-05-01 10:00:00")
@@ -92,8 +93,8 @@ Public Class SyncTests
         Dim iSeen As Integer = m_client.Updates.Count
         Dim iMessages As Integer = m_client.Messages.Count
         m_server.WriteList("zones", "id,name,polygon_json,map_id,deleted_at", "1,Gate,,4,")
-        WaitFor(Function() m_client.UpdatesOf("zones", iSeen).Any(), "the pass started by the new versions hash")
-        Assert.Contains(m_client.Messages.Skip(iMessages), Function(m) m.StartsWith("New Hash Received"))
+        WaitFor(Function() m_client.Messages.Skip(iMessages).Any(Function(m) m.StartsWith("New Hash Received")), "the new versions hash")
+        WaitFor(Function() m_client.UpdatesOf("zones", iSeen).Any(), "the pass the new versions hash starts")
         Assert.Equal("Gate", Zones()(1)("name"))
     End Function
 End Class
