@@ -139,10 +139,10 @@ Namespace Ralvaria.Utilities
         ''' <summary>The number of rows changed (0 for a statement that changes none), or -1 with sErr set.</summary>
         Public Function ExecuteNonQuery(sSQL As String, ByRef sErr As String, conn As DbConnection, trans As DbTransaction) As Integer
             Try
-                sSQL = PrepareSQL(sSQL)
-                If String.IsNullOrWhiteSpace(sSQL) Then Return 0
                 Return Run(conn, Function(c)
                                      Using cmd = NewDbCommand(sSQL, c, trans)
+                                         ' A statement the adaptation drops leaves nothing to run.
+                                         If String.IsNullOrWhiteSpace(cmd.CommandText) Then Return 0
                                          Return Math.Max(cmd.ExecuteNonQuery(), 0)
                                      End Using
                                  End Function)

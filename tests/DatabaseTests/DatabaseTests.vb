@@ -18,6 +18,13 @@ Public Class DatabaseTests
         Return db
     End Function
 
+    Private Function OpenInitializedDatabase() As TestSyncDB
+        Dim db = OpenSavedDatabase()
+        Dim sErr As String = ""
+        Assert.True(db.InitializeDatabase(sErr), sErr)
+        Return db
+    End Function
+
     Private Function TableNames(db As cDb) As List(Of String)
         Return db.GetDataTableBySQL("SELECT name FROM sqlite_master WHERE type='table'").Rows.Cast(Of DataRow).Select(Function(r) CStr(r("name"))).ToList()
     End Function
@@ -32,9 +39,8 @@ Public Class DatabaseTests
 
     <Fact>
     Public Sub NewDatabaseGetsEnabledTablesAndVersion()
-        Dim db = OpenSavedDatabase()
+        Dim db = OpenInitializedDatabase()
         Dim sErr As String = ""
-        Assert.True(db.InitializeDatabase(sErr), sErr)
         Dim names = TableNames(db.GetDb())
         For Each t In db.GetTables(True)
             Assert.Contains(t.getTableName(), names)
@@ -45,9 +51,8 @@ Public Class DatabaseTests
 
     <Fact>
     Public Sub OlderDatabaseIsMigratedAndCurrentOneLeftAlone()
-        Dim db = OpenSavedDatabase()
+        Dim db = OpenInitializedDatabase()
         Dim sErr As String = ""
-        Assert.True(db.InitializeDatabase(sErr), sErr)
         Dim cdb = db.GetDb()
         cdb.ExecuteNonQuery("INSERT INTO zones(name) VALUES ('Lobby')", sErr, Nothing, Nothing)
 
@@ -65,9 +70,8 @@ Public Class DatabaseTests
 
     <Fact>
     Public Sub SettingsReadDefaultsAndUpsert()
-        Dim db = OpenSavedDatabase()
+        Dim db = OpenInitializedDatabase()
         Dim sErr As String = ""
-        Assert.True(db.InitializeDatabase(sErr), sErr)
         Dim settings As New cSettings
         settings.InitializeSettings(db.ConnectionString, db.ConnectionType)
         Assert.Equal(443, settings.ServerPort)
@@ -84,9 +88,7 @@ Public Class DatabaseTests
 
     <Fact>
     Public Sub VersionsAreSetReadListedAndHashed()
-        Dim db = OpenSavedDatabase()
-        Dim sErr As String = ""
-        Assert.True(db.InitializeDatabase(sErr), sErr)
+        Dim db = OpenInitializedDatabase()
         Dim cdb = db.GetDb()
         Dim lTables = New List(Of GenericTable) From {New ZonesTable, New ReadersTable}
         Dim sEmptyHash = CalculateListVersionHash(cdb, lTables)
