@@ -126,7 +126,7 @@ Public Class XPEAPIAndDatabaseInterface
 
         Dim iCount As Integer = 0
         For Each a As MusterActivityData In lstAllMusterActivities
-            If a.reader_id = rdr.id Then iCount += 1
+            If a.reader_id = rdr.id AndAlso a.entry_granted Then iCount += 1
         Next
 
         Return iCount
@@ -135,6 +135,9 @@ Public Class XPEAPIAndDatabaseInterface
     Public Function GetMusterScanRejectCountForReader(rdr As ReaderData) As Integer
 
         Dim iCount As Integer = 0
+        For Each a As MusterActivityData In lstAllMusterActivities
+            If a.reader_id = rdr.id AndAlso Not a.entry_granted Then iCount += 1
+        Next
 
         Return iCount
 

@@ -14,13 +14,15 @@ Public Class DataInterfaceTests
     End Sub
 
     <Fact>
-    Public Sub Reads_a_sites_muster_activities_newest_first_and_counts_them_per_reader()
+    Public Sub Reads_a_sites_muster_activities_newest_first_and_counts_granted_and_rejected_per_reader()
         Dim api = NewApi(), sErr As String = ""
         Dim lst = api.GetMusterActivities(7, sErr)
         Assert.Equal({2, 1, 1}, lst.Select(Function(a) a.reader_id))
         Assert.Equal(New Date(2024, 5, 1, 10, 2, 0), lst(0).timestamp)
-        Assert.Equal(2, api.GetMusterScanCountForReader(api.htAllReaders(1)))
+        Assert.Equal(1, api.GetMusterScanCountForReader(api.htAllReaders(1)))
+        Assert.Equal(1, api.GetMusterScanRejectCountForReader(api.htAllReaders(1)))
         Assert.Equal(1, api.GetMusterScanCountForReader(api.htAllReaders(2)))
+        Assert.Equal(0, api.GetMusterScanRejectCountForReader(api.htAllReaders(2)))
     End Sub
 
     <Fact>

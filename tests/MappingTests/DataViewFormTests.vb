@@ -13,7 +13,7 @@ Public Class DataViewFormTests
             f.Show()
             Assert.Equal("Readers,2|Zones,3", Rows(f, "olvSummaries"))
             Assert.Equal("Building,3", Rows(f, "olvZones"))
-            Assert.Equal("Muster point,2,0,2", Rows(f, "olvMusterReaders"))
+            Assert.Equal("Muster point,1,1,2", Rows(f, "olvMusterReaders"))
 
             Ins("readers", "name", "Gate C")
             Ins("map_view_objects", "map_view_id,record_type,record_id,name,exclude_from_details", 1, 3, 3, "", False)

@@ -6,7 +6,7 @@ Imports Ralvaria.DatabaseSyncClient
 ''' <summary>
 ''' A temp SQLite file whose tables come from 003's own definitions, holding map view 1 ("Lobby
 ''' view", muster site 7): zones Site(1) > Building(2) > Room(3) with 1, 1 and 2 users; readers
-''' Gate A(1) and Gate B(2); three muster scans at site 7 and one at site 8; two summaries; and
+''' Gate A(1) and Gate B(2); three muster scans at site 7 (Gate A's second one rejected) and one at site 8; two summaries; and
 ''' placed on the view the zone Building, the muster reader Gate A and the excluded zone Site.
 ''' </summary>
 Public MustInherit Class MapDbTest
@@ -34,7 +34,7 @@ Public MustInherit Class MapDbTest
         Ins("reader_locations", "reader_id,location_lat_lng", 1, "51.5;-0.12")
         Ins("muster_activities", "muster_site_id,reader_id,timestamp", 7, 1, "2024-05-01 10:00:00")
         Ins("muster_activities", "muster_site_id,reader_id,timestamp", 7, 2, "2024-05-01 10:02:00")
-        Ins("muster_activities", "muster_site_id,reader_id,timestamp", 7, 1, "2024-05-01 10:01:00")
+        Ins("muster_activities", "muster_site_id,reader_id,timestamp,entry_granted", 7, 1, "2024-05-01 10:01:00", False)
         Ins("muster_activities", "muster_site_id,reader_id,timestamp", 8, 2, "2024-05-01 10:03:00")
         Ins("map_view_summaries", "map_view_id,name,query_sql,display_order", 1, "Zones", "SELECT COUNT(*) FROM zones", 2)
         Ins("map_view_summaries", "map_view_id,name,query_sql,display_order", 1, "Readers", "SELECT COUNT(*) FROM readers", 1)
