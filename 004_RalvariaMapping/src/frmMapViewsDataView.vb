@@ -219,6 +219,7 @@ Public Class frmMapViewsDataView
 			Dim rejected_count As Integer = m_sharedAPI.GetMusterScanRejectCountForReader(rdr)
 			obj.rejected_count = rejected_count
 		Next
+		olvMusterReaders.Refresh()
 		olvZones.Refresh()
 		olvSummaries.Refresh()
 
@@ -295,6 +296,7 @@ Public Class frmMapViewsDataView
 				Next
 			ElseIf sList = "muster_activities" Then
 				Dim lstMusterActivities As List(Of MusterActivityData) = m_sharedAPI.GetMusterActivities(m_mapView.muster_site_id, sError)
+				RefreshAllDataViews()
 			End If
 
 			' Every update rebinds RecordData from the API's reader and zone tables so the objects

@@ -97,6 +97,14 @@ Namespace BrightIdeasSoftware
             End If
         End Sub
 
+        ''' <summary>Shows every row's object's current values again, then repaints.</summary>
+        Public Overrides Sub Refresh()
+            For Each item As ListViewItem In Items
+                FillRow(item)
+            Next
+            MyBase.Refresh()
+        End Sub
+
         Public Sub UpdateObjects(modelObjects As ICollection)
             For Each o As Object In modelObjects
                 UpdateObject(o)

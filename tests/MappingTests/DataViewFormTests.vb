@@ -21,6 +21,11 @@ Public Class DataViewFormTests
             f.SynchDoneHandler()
             Assert.Equal("Readers,3|Zones,3", Rows(f, "olvSummaries"))
             Assert.Equal("Building,3|Room,2", Rows(f, "olvZones"))
+
+            Ins("muster_activities", "muster_site_id,reader_id,timestamp", 7, 1, "2024-05-01 10:04:00")
+            f.ListUpdatedHandler("muster_activities", 1, New List(Of Integer) From {5}, New List(Of Integer), New List(Of Integer))
+            f.SynchDoneHandler()
+            Assert.Equal("Muster point,2,1,3", Rows(f, "olvMusterReaders"))
         End Using
     End Sub
 End Class
