@@ -32,14 +32,14 @@ Public Class MapData
 
         name = NullToString(dr("name"), "")
         description = NullToString(dr("description"), "")
-        ' height, width and meters_per_pixel are read through NullToInteger, so a null column
+        ' height, width and meters_per_pixel are read through NullToDecimal, so a null column
         ' stores -1.
-        height = NullToInteger(dr("height"), -1)
-        width = NullToInteger(dr("width"), -1)
+        height = NullToDecimal(dr("height"), -1)
+        width = NullToDecimal(dr("width"), -1)
         google_map_json = NullToString(dr("google_map_json"), "")
         reference_points = NullToString(dr("reference_points"), "")
         clockwise_rotation_to_north_alignment = NullToString(dr("clockwise_rotation_to_north_alignment"), "")
-        meters_per_pixel = NullToInteger(dr("meters_per_pixel"), -1)
+        meters_per_pixel = NullToDecimal(dr("meters_per_pixel"), -1)
         ' Cleared first so refilling an existing object never keeps the previous image.
         ba_image = Nothing
         ' The column lookup runs outside the Try, so the row must contain ba_image. A value that

@@ -10,11 +10,11 @@ Public Class ReaderLocationData
     <DataMember()> Public timestamp As DateTime
 
     ''' <summary>
-    ''' Takes the text before the first comma, parsed with the current culture. It throws when
+    ''' Takes the text before the first comma, parsed with a dot as the decimal mark. It throws when
     ''' location_lat_lng is Nothing or empty.
     ''' </summary>
     Public Function GetLatitude() As Double
-        Return Double.Parse(location_lat_lng.Split(","c)(0))
+        Return Double.Parse(location_lat_lng.Split(","c)(0), Globalization.CultureInfo.InvariantCulture)
     End Function
 
     ''' <summary>
@@ -22,7 +22,7 @@ Public Class ReaderLocationData
     ''' is ignored.
     ''' </summary>
     Public Function GetLongitude() As Double
-        Return Double.Parse(location_lat_lng.Split(","c)(1))
+        Return Double.Parse(location_lat_lng.Split(","c)(1), Globalization.CultureInfo.InvariantCulture)
     End Function
 
     Public Sub New()

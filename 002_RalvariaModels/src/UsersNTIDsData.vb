@@ -20,11 +20,12 @@ Option Explicit On
     Public Overrides Sub Fill(dr As DataRow)
         ' Base columns are filled first, then the fields declared in this class.
         Call MyBase.Fill(dr)
-        ' A database null user_id becomes -1, and null ntid or sid values become empty
-        ' strings.
+        ' A database null user_id or application_id becomes -1, and null ntid or sid values
+        ' become empty strings. application_id is read only where the row has that column.
         Me.user_id = NullToInteger(dr.Item("user_id"), -1)
         Me.ntid = NullToString(dr.Item("ntid"), "")
         Me.sid = NullToString(dr.Item("sid"), "")
+        If dr.Table.Columns.Contains("application_id") Then Me.application_id = NullToInteger(dr.Item("application_id"), -1)
     End Sub
 
     Public Overrides Function GetSingularName() As String

@@ -27,6 +27,14 @@ Namespace Ralvaria.Utilities
             Return iDefault
         End Function
 
+        ''' <summary>Nothing, DBNull and text that is not a number give dDefault; fractions are kept.</summary>
+        Public Function NullToDecimal(o As Object, dDefault As Decimal) As Decimal
+            If IsNullValue(o) Then Return dDefault
+            Dim d As Decimal
+            If Decimal.TryParse(Convert.ToString(o, Globalization.CultureInfo.InvariantCulture), Globalization.NumberStyles.Any, Globalization.CultureInfo.InvariantCulture, d) Then Return d
+            Return dDefault
+        End Function
+
         Public Function NullToInt(o As Object, iDefault As Integer) As Integer
             Return NullToInteger(o, iDefault)
         End Function

@@ -45,6 +45,15 @@ Public Class ModelTests
     End Sub
 
     <Fact>
+    Public Sub FillKeepsFractionsAndOptionalColumns()
+        Dim m As New MapData(Row("id name description height width google_map_json reference_points clockwise_rotation_to_north_alignment meters_per_pixel ba_image", "meters_per_pixel", 0.5D, "width", 640.25))
+        Assert.Equal(0.5D, m.meters_per_pixel)
+        Assert.Equal(640.25D, m.width)
+        Assert.Equal(3, New UsersNTIDsData(Row("id user_id ntid sid application_id", "application_id", 3)).application_id)
+        Assert.Equal(0, New UsersNTIDsData(Row("id user_id ntid sid")).application_id)
+    End Sub
+
+    <Fact>
     Public Sub ReaderProfileTakesColumnsThenJsonAndRoundTrips()
         Const cols As String = "id name mifare_key_a mifare_key_b json_settings disable_login freedom_access doors_selected"
         Dim p As New ReaderProfileData(Row(cols, "name", "P", "mifare_key_a", "A",
@@ -123,11 +132,17 @@ Public Class ModelTests
 
     <Fact>
     Public Sub ReaderLocationLatitudeAndLongitude()
-        Thread.CurrentThread.CurrentCulture = CultureInfo.InvariantCulture
+        ' Stored text uses a dot, whatever the machine's decimal mark.
+        Dim ci = Thread.CurrentThread.CurrentCulture
+        Thread.CurrentThread.CurrentCulture = New CultureInfo("de-DE")
         Dim l As New ReaderLocationData(Row("id reader_id location_lat_lng", "reader_id", 4, "location_lat_lng", "51.5;-0.12"))
         Assert.Equal(4, l.reader_id)
-        Assert.Equal(51.5, l.GetLatitude())
-        Assert.Equal(-0.12, l.GetLongitude())
+        Try
+            Assert.Equal(51.5, l.GetLatitude())
+            Assert.Equal(-0.12, l.GetLongitude())
+        Finally
+            Thread.CurrentThread.CurrentCulture = ci
+        End Try
         Dim n As New ReaderLocationData(Row("id reader_id location_lat_lng"))
         Assert.Equal(-1, n.reader_id)
         Assert.ThrowsAny(Of Exception)(Function() n.GetLongitude())
