@@ -285,7 +285,8 @@ Public Class frmSettings
                     settings.SSLWebSocket = False
                 Catch ex As Exception
                     writeToLog($"Failed to Clear Database: {ex.Message}")
-                    If dbTrans IsNot Nothing Then
+                    ' A committed transaction has no connection left and cannot be rolled back.
+                    If dbTrans IsNot Nothing AndAlso dbTrans.Connection IsNot Nothing Then
                         dbTrans.Rollback()
                     End If
                 Finally
