@@ -366,10 +366,11 @@ Public Class frmSettings
                 Catch ex As Exception
                 End Try
                 If Not bSuccess Then
-                    m_sCredential = ParseURL(sResponse, "credential")
                     ' CInt throws if reader_id is missing or not numeric, and the outer Catch
-                    ' turns that into a "Failed to get Credential" message.
+                    ' turns that into a "Failed to get Credential" message before the
+                    ' credential is taken.
                     m_iReaderID = CInt(ParseURL(sResponse, "reader_id"))
+                    m_sCredential = ParseURL(sResponse, "credential")
                 End If
 
                 ' Settings are written only after a successful reply, so a failed attempt leaves
