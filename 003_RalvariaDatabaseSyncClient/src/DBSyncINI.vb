@@ -316,9 +316,9 @@ Public Class cDatabaseSync
         g_HttpClient = New cHTTPClient
         ' When no credential is stored, the settings dialog is shown once. If it is still missing
         ' afterwards, no sync thread is created and False is returned.
-        If String.IsNullOrEmpty(m_Settings.Credential) Or String.IsNullOrEmpty(m_Settings.ReaderID) Then
+        If String.IsNullOrEmpty(m_Settings.Credential) Or m_Settings.ReaderID = 0 Then
             objSettings.ShowSettingsDialog(m_Settings, m_RalvariaDb, False, m_bXPTrack)
-            If String.IsNullOrEmpty(m_Settings.Credential) Or String.IsNullOrEmpty(m_Settings.ReaderID) Then
+            If String.IsNullOrEmpty(m_Settings.Credential) Or m_Settings.ReaderID = 0 Then
                 sErr = "Failed to initialize Sync.  Credential not set"
                 bInit = False
             End If
