@@ -213,7 +213,7 @@ Module modXPTrackDatabaseCreate
     ''' <param name="dbtype">SQLite or SQL Server</param>
     ''' <param name="sErr">Error Message</param>
     ''' <returns>Connections String Or Empty String</returns>
-    Public Function TryToOpenNewDBFile(ByVal OpenFileDialog As System.Windows.Forms.FileDialog, ByVal dbtype As DB_TYPES, ByVal sErr As String) As String
+    Public Function TryToOpenNewDBFile(ByVal OpenFileDialog As System.Windows.Forms.FileDialog, ByVal dbtype As DB_TYPES, ByRef sErr As String) As String
         ' The loop repeats only on No, so starting at Cancel ends it unless the user chooses
         ' otherwise.
         Dim result As MsgBoxResult = MsgBoxResult.Cancel
