@@ -372,6 +372,7 @@ Public Class frmDBInfo
             Dim db As cDb = New cDb(sConn, cDb.GetDbConnNameType(iType))
             Dim conn As DbConnection = db.CreateDbConnection(sErr)
             conn.Open()
+            conn.Dispose()
         Catch ex As Exception
             sErr = ex.Message
             bSuccess = False
