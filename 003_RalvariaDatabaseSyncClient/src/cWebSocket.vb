@@ -165,6 +165,9 @@ Public Class cWebSocket
 
         Try
             If Not ws Is Nothing Then
+                ' The old socket's late Closed or Error must not mark a newer stream disconnected.
+                RemoveHandler ws.Closed, AddressOf WebsocketConnectionClosed
+                RemoveHandler ws.Error, AddressOf WebsocketConnectionError
                 ws.Close()
                 ws.Dispose()
             End If
