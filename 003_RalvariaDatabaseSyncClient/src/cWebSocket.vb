@@ -238,6 +238,9 @@ Public Class cWebSocket
     End Sub
 
     Sub WebsocketConnectionOpened(sender As Object, e As EventArgs)
+        SyncLock dtLastUpdateLock
+            m_dtLastUpdate = Now
+        End SyncLock
         m_bLiveStreamConnected = True
 
         RaiseEvent ReaderStreamConnected()
