@@ -123,8 +123,8 @@ Public MustInherit Class cSyncDB
                     ' here.
                     If Not cDBConn.State = 0 Then
                         cDBConn.Close()
-                        cDBConn.Dispose()
                     End If
+                    cDBConn.Dispose()
                     cDBConn = Nothing
                 End If
             End Try
@@ -336,8 +336,9 @@ Public MustInherit Class cSyncDB
 
     ''' <summary>
     ''' This reads the SQL Server extended property DBVersion on dbo.&lt;table&gt;. It returns -1
-    ''' when the property is absent, not an integer, or the query fails. A passed connection and
-    ''' transaction are reused; only a connection opened here is closed.
+    ''' when the property is absent or the query fails, and 0 when it is not an integer, so that
+    ''' AddOrUpdateExtendedPropertyDBVersion updates it. A passed connection and transaction are
+    ''' reused; only a connection opened here is closed.
     ''' </summary>
     Private Function GetExtendedPropertyDBVersion(sTable As String, Optional conn As DbConnection = Nothing, Optional trans As DbTransaction = Nothing) As Integer
         Dim bConnNew As Boolean = False
@@ -394,15 +395,15 @@ Public MustInherit Class cSyncDB
     Public Sub AddOrUpdateExtendedPropertyDBVersion(sTable As String, propValue As String, conn As DbConnection, trans As DbTransaction)
         Dim bConnNew As Boolean = False
 
-        If conn Is Nothing Then
-            bConnNew = True
-            conn = m_db.CreateDbConnection("")
-            conn.Open()
-        End If
-
-        Dim cmd As DbCommand = conn.CreateCommand
-
         Try
+            If conn Is Nothing Then
+                bConnNew = True
+                conn = m_db.CreateDbConnection("")
+                conn.Open()
+            End If
+
+            Dim cmd As DbCommand = conn.CreateCommand
+
             If Not trans Is Nothing Then
                 cmd.Transaction = trans
             End If
