@@ -758,6 +758,7 @@ Public Class cServerSync
                             bResult = True
                         Catch ex As Exception
                             sErr = "Failed to Build Insert Command: " & ex.Message
+                            RaiseEvent SyncMessage(sErr, LOG_LEVEL.ERROR)
                             bResult = False
                             Exit Do
                         End Try
@@ -892,7 +893,7 @@ Public Class cServerSync
 
         Else
             clsParams = BuildInsertCommand(sTable, conn, trans, db)
-            htInsertCommands.Add(sTable, clsParams)
+            If clsParams.sCommandText <> "" Then htInsertCommands.Add(sTable, clsParams)
 
         End If
 
@@ -939,7 +940,7 @@ Public Class cServerSync
         Else
 
             clsParams = BuildUpdateCommandUsingDbSchema(sTable, conn, trans, db)
-            htUpdateCommands.Add(sTable, clsParams)
+            If clsParams.sCommandText <> "" Then htUpdateCommands.Add(sTable, clsParams)
 
 
         End If
@@ -1241,6 +1242,9 @@ Public Class cServerSync
             MsgBox("Error occurred during list update: " & vbNewLine & ex.Message)
             rt.bResult = False
         Finally
+            If Not oZipFile Is Nothing Then
+                oZipFile.Dispose()
+            End If
             If sTempServerFile = "" = False Then
                 If IO.File.Exists(sTempServerFile) Then
                     Try
