@@ -302,7 +302,7 @@ Public Class MapInformation
         Dim bmp As Bitmap = Nothing
         Dim imgZoomed As Image = Nothing
         Try
-            If thisMap.Image IsNot Nothing Then thisMap.Image.Dispose()
+            Dim imgShown As Image = thisMap.Image
 
             If iZoom <> 100 Then
                 'sets size of map according to the zoom image size
@@ -549,8 +549,10 @@ Public Class MapInformation
             End If
             thisPanel.VerticalScroll.Value = vScrollValue
 
-            ' The picture box now holds bmp, and the next call disposes it before drawing again.
+            ' The picture box now holds bmp; the image it showed is disposed only once replaced, and
+            ' bmp in turn when the next call has drawn its own.
             thisMap.Image = bmp
+            If imgShown IsNot Nothing Then imgShown.Dispose()
             thisPanel.Invalidate()
 
         Catch ex As Exception

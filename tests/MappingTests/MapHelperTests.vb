@@ -59,6 +59,10 @@ Public Class MapHelperTests
         Assert.Equal(Color.SteelBlue.ToArgb, shown.GetPixel(at.X + 3, at.Y + 33).ToArgb)
         Assert.Same(zone, map.HitDetectZoneRects(New Point(at.X + 50, at.Y + 30)))
         Assert.Null(map.HitDetectZoneRects(New Point(10, 10)))
+        ' A redraw that cannot draw keeps the last map shown.
+        Call New MapInformation().UpdateMap(pnl, pb, 50)
+        Assert.Equal(Color.Red.ToArgb, CType(pb.Image, Bitmap).GetPixel(at.X + 3, at.Y + 3).ToArgb)
+        Assert.Equal(20, DrawDeMusterButton(pb, at, 40, 20).Height)
     End Sub
 
     <Fact>
