@@ -12,6 +12,7 @@ Public Class MapHelperTests
         Dim g As GeoCoordinate = getGeoCoordinateFromMapPoint(p, r0, r1, r2)
         Assert.Equal(9, g.Latitude, 4)
         Assert.Equal(21, g.Longitude, 4)
+        Assert.Equal(New Point(200, 200), GeoToImage(getTransformFromRefPoints(r0, r1, r2), New GeoCoordinate(9, 21)))
         Assert.Throws(Of Exception)(Function() New MapInformation().GetMapPointFromGPSLatLong(9, 21))
     End Sub
 
