@@ -29,17 +29,17 @@ Public Class ReferencePoint
         Me.ref_loc_lng = ref_loc_lng
     End Sub
     ''' <summary>
-    ''' X is latitude and Y is longitude. Text that fails Single.TryParse under the current culture
+    ''' X is latitude and Y is longitude. Text that fails Single.TryParse with a dot decimal mark
     ''' becomes -1 for that axis.
     ''' </summary>
     Public Function GetGeoPoint() As PointF
         Dim latitude As Single
-        If Not Single.TryParse(ref_loc_lat, latitude) Then
+        If Not Single.TryParse(ref_loc_lat, Globalization.NumberStyles.Float Or Globalization.NumberStyles.AllowThousands, Globalization.CultureInfo.InvariantCulture, latitude) Then
             latitude = -1
         End If
 
         Dim longitude As Single
-        If Not Single.TryParse(ref_loc_lng, longitude) Then
+        If Not Single.TryParse(ref_loc_lng, Globalization.NumberStyles.Float Or Globalization.NumberStyles.AllowThousands, Globalization.CultureInfo.InvariantCulture, longitude) Then
             longitude = -1
         End If
 

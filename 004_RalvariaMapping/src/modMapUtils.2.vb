@@ -21,10 +21,11 @@ Public Module modMapUtils
     End Function
 
     Public Function getTransformFromRefPoints(ref1 As ReferencePoint, ref2 As ReferencePoint, ref3 As ReferencePoint) As (Double, Double, Double, Double, Double, Double)
-        ' Double.Parse uses the current culture and throws on text it cannot read.
-        Dim rf1 As New GeoCoordinate(Double.Parse(ref1.ref_loc_lat), Double.Parse(ref1.ref_loc_lng))
-        Dim rf2 As New GeoCoordinate(Double.Parse(ref2.ref_loc_lat), Double.Parse(ref2.ref_loc_lng))
-        Dim rf3 As New GeoCoordinate(Double.Parse(ref3.ref_loc_lat), Double.Parse(ref3.ref_loc_lng))
+        ' Double.Parse reads the stored dot decimal mark on every machine and throws on text it
+        ' cannot read.
+        Dim rf1 As New GeoCoordinate(Double.Parse(ref1.ref_loc_lat, CultureInfo.InvariantCulture), Double.Parse(ref1.ref_loc_lng, CultureInfo.InvariantCulture))
+        Dim rf2 As New GeoCoordinate(Double.Parse(ref2.ref_loc_lat, CultureInfo.InvariantCulture), Double.Parse(ref2.ref_loc_lng, CultureInfo.InvariantCulture))
+        Dim rf3 As New GeoCoordinate(Double.Parse(ref3.ref_loc_lat, CultureInfo.InvariantCulture), Double.Parse(ref3.ref_loc_lng, CultureInfo.InvariantCulture))
 
         Return CalculateAffineTransform(ref1.point, rf1, ref2.point, rf2, ref3.point, rf3)
     End Function

@@ -13,6 +13,16 @@ Public Class MapHelperTests
         Assert.Equal(9, g.Latitude, 4)
         Assert.Equal(21, g.Longitude, 4)
         Assert.Equal(New Point(200, 200), GeoToImage(getTransformFromRefPoints(r0, r1, r2), New GeoCoordinate(9, 21)))
+        ' Stored coordinates use a dot whatever the machine's culture.
+        Dim culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Dim r3 As New ReferencePoint(New PointF(100, 100), "10.5", "20.5")
+            Assert.Equal(10.5, getGeoCoordinateFromMapPoint(r3.point, r3, r1, r2).Latitude, 4)
+            Assert.Equal(New PointF(10.5, 20.5), r3.GetGeoPoint)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
         Assert.Throws(Of Exception)(Function() New MapInformation().GetMapPointFromGPSLatLong(9, 21))
     End Sub
 
