@@ -150,8 +150,8 @@ Public Class frmMapViewsDataView
 			UpdateAllSummaries()
 		End If
 		m_htSelecteMapViewObjects.Clear()
-		olvMusterReaders.Items.Clear()
-		olvZones.Items.Clear()
+		olvMusterReaders.ClearObjects()
+		olvZones.ClearObjects()
 		Dim sError As String = ""
 		Dim lstMusterActivities As List(Of MusterActivityData) = m_sharedAPI.GetMusterActivities(m_mapView.muster_site_id, sError)
 		Dim lstMapViewObjects As List(Of MapViewObjectData) = m_sharedAPI.GetMapViewObjects(m_mapView.id)

@@ -42,8 +42,8 @@ Namespace BrightIdeasSoftware
     End Class
 
     ''' <summary>
-    ''' Each row's Tag holds its model object, so the ListView's own Items.Clear also clears the
-    ''' objects.
+    ''' Each row's Tag holds its model object. As in ObjectListView, the objects are also kept apart
+    ''' from the rows, so the ListView's own Items.Clear leaves them in Objects.
     ''' </summary>
     Public Class ObjectListView
         Inherits ListView
@@ -64,13 +64,11 @@ Namespace BrightIdeasSoftware
             FullRowSelect = True
         End Sub
 
+        Private ReadOnly m_objects As New ArrayList
+
         Public ReadOnly Property Objects As IEnumerable
             Get
-                Dim lst As New ArrayList
-                For Each item As ListViewItem In Items
-                    lst.Add(item.Tag)
-                Next
-                Return lst
+                Return m_objects
             End Get
         End Property
 
@@ -82,6 +80,7 @@ Namespace BrightIdeasSoftware
         End Property
 
         Public Sub AddObject(modelObject As Object)
+            m_objects.Add(modelObject)
             Dim item As New ListViewItem With {.Tag = modelObject}
             FillRow(item)
             Items.Add(item)
@@ -112,11 +111,13 @@ Namespace BrightIdeasSoftware
         End Sub
 
         Public Sub RemoveObject(modelObject As Object)
+            m_objects.Remove(modelObject)
             Dim item As ListViewItem = FindItem(modelObject)
             If item IsNot Nothing Then Items.Remove(item)
         End Sub
 
         Public Sub ClearObjects()
+            m_objects.Clear()
             Items.Clear()
         End Sub
 
