@@ -190,7 +190,7 @@ Public Class XPEAPIAndDatabaseInterface
         Dim sErr As String = ""
         Dim mvol As New List(Of MapViewObjectData)
         If Not bUseAPI Then
-            Dim dt As DataTable = m_db.GetDataTableBySQL("SELECT * from map_view_objects where map_view_id=" & iMapViewID, Nothing, Nothing, "")
+            Dim dt As DataTable = m_db.GetDataTableBySQL("SELECT * from map_view_objects where deleted_at IS NULL and map_view_id=" & iMapViewID, Nothing, Nothing, "")
             If dt IsNot Nothing Then
                 For Each r As DataRow In dt.Rows
                     Dim D As MapViewObjectData = New MapViewObjectData(r)

@@ -33,6 +33,12 @@ Public Class DataInterfaceTests
     End Sub
 
     <Fact>
+    Public Sub Reads_a_views_objects_without_the_deleted_ones()
+        Ins("map_view_objects", "map_view_id,record_type,record_id,name,exclude_from_details,deleted_at", 1, 3, 3, "", False, "2024-05-02 08:00:00")
+        Assert.Equal({1, 2, 3}, NewApi().GetMapViewObjects(1).Select(Function(o) o.id))
+    End Sub
+
+    <Fact>
     Public Sub ListUpdatedHandler_applies_inserted_updated_and_removed_ids()
         Dim api = NewApi(), sErr As String = ""
         Ins("zones", "name,parent_zone_id", "Annex", 1)
