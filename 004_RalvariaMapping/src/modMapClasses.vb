@@ -36,7 +36,7 @@ Public Class MapInformation
 
     ''' <summary>
     ''' Zero means ZoomImage has not run yet, and the Convert functions then pass coordinates
-    ''' through unchanged. ZoomImage never leaves it at zero.
+    ''' through unchanged. ZoomImage leaves it at zero only while no zoomed image could be made.
     ''' </summary>
     Public iCurrentZoomFactor As Integer = 0
 
@@ -109,11 +109,12 @@ Public Class MapInformation
     ''' <summary>
     ''' iZoomFactor is a percentage of the original size. If SetImageZoom cannot create the bitmap,
     ''' the previous zoomed image and its size stay, while iCurrentZoomFactor still takes the new
-    ''' value.
+    ''' value; with no previous zoomed image nothing changes.
     ''' </summary>
     Public Sub ZoomImage(iZoomFactor As Integer)
         If iZoomFactor = 0 Then iZoomFactor = 1 ' atleast zoom
         SetImageZoom(imgMapImageZoomed, imgMapImageOriginal, iZoomFactor)
+        If imgMapImageZoomed Is Nothing Then Return
         Me.iZoomedWidth = imgMapImageZoomed.Width
         Me.iZoomedHeight = imgMapImageZoomed.Height
         iCurrentZoomFactor = iZoomFactor
@@ -208,7 +209,7 @@ Public Class MapInformation
             Catch ex As Exception
                 Return
             End Try
-            imageToSet = Nothing
+            If imageToSet IsNot Nothing AndAlso imageToSet IsNot srcImage Then imageToSet.Dispose()
             imageToSet = b
             Dim g As Graphics = Graphics.FromImage(b)
             g.SmoothingMode = SmoothingMode.HighQuality
@@ -355,7 +356,9 @@ Public Class MapInformation
                                 ' A zoomed X or Y of exactly zero is also treated as unset, so a
                                 ' point on the left or top edge is not drawn.
                                 If ptRefPointZoomedLocation.X <> 0 AndAlso ptRefPointZoomedLocation.Y <> 0 Then
-                                    g.FillEllipse(New SolidBrush(m_mapRefPointColors(kvp.Key)), ptRefPointZoomedLocation.X - iRefPointRadius, ptRefPointZoomedLocation.Y - iRefPointRadius, iRefPointDiameter, iRefPointDiameter)
+                                    Using refBrush As New SolidBrush(m_mapRefPointColors(kvp.Key))
+                                        g.FillEllipse(refBrush, ptRefPointZoomedLocation.X - iRefPointRadius, ptRefPointZoomedLocation.Y - iRefPointRadius, iRefPointDiameter, iRefPointDiameter)
+                                    End Using
                                 End If
                             End If
                         End If
@@ -431,6 +434,8 @@ Public Class MapInformation
                     Dim nameTextRect As New RectangleF(nameDrawRect.X + 5, nameDrawRect.Y, nameDrawRect.Width - 10, nameDrawRect.Height)
                     Dim font As Font = MapUtils.GetAdjustedFont(g, thisZoneRect.Name(), thisZoneRect.nameFont, nameTextRect.Size)
                     g.DrawString(thisZoneRect.Name, font, nameTextBrush, nameTextRect, sf)
+                    nameTextBrush.Dispose()
+                    If font IsNot thisZoneRect.nameFont Then font.Dispose()
 
 
                     Dim countDrawRect As New RectangleF(thisZoneRect.rectangle.X, thisZoneRect.rectangle.Y + (height / 2), width, height / 2)
@@ -456,6 +461,8 @@ Public Class MapInformation
 
                     Dim countTextRect As New RectangleF(countDrawRect.X + 5, countDrawRect.Y, countDrawRect.Width - 10, countDrawRect.Height)
                     g.DrawString(thisZoneRect.count.ToString, thisZoneRect.countFont, countTextBrush, countTextRect, sf)
+                    countTextBrush.Dispose()
+                    sf.Dispose()
 
 
                     ' Added after drawing so the next zone avoids this one.
@@ -490,7 +497,9 @@ Public Class MapInformation
                                 Dim irectdiameter As Integer = mapPointName.diameter \ 2 ' Use integer division
                                 If location.X <> 0 AndAlso location.Y <> 0 Then
                                     'draw black border
-                                    g.FillEllipse(New SolidBrush(mapPointName.nameBgColor), location.X - irectdiameter, location.Y - irectdiameter, mapPointName.diameter, mapPointName.diameter)
+                                    Using bgBrush As New SolidBrush(mapPointName.nameBgColor)
+                                        g.FillEllipse(bgBrush, location.X - irectdiameter, location.Y - irectdiameter, mapPointName.diameter, mapPointName.diameter)
+                                    End Using
                                     g.DrawEllipse(If(mapPointName.Blink, limeGreenBorderPen, blackBorderPen), location.X - irectdiameter, location.Y - irectdiameter, mapPointName.diameter, mapPointName.diameter)
                                 End If
                                 Dim sf As New StringFormat
@@ -514,6 +523,8 @@ Public Class MapInformation
                                 Else
                                     g.DrawString(mapPointName.Name, nameFont, nameTextBrush, location.X + irectdiameter, location.Y - irectdiameter)
                                 End If
+                                nameTextBrush.Dispose()
+                                sf.Dispose()
                                 imageMapPointNames.Add(mapPointName)
                             End If
                         Next
@@ -522,6 +533,7 @@ Public Class MapInformation
 
 
                 iRefPointDiameter = 25
+                iRefPointRadius = iRefPointDiameter \ 2
 
                 ' An unset reader point equals Nothing, that is (0,0), so a reader at the origin
                 ' is not drawn either.
@@ -530,13 +542,21 @@ Public Class MapInformation
                         Dim ptTestLoc As PointF = ConvertPointToZoomed(testReaderPoint)
 
                         If ptTestLoc.X <> 0 AndAlso ptTestLoc.Y <> 0 Then
-                            g.FillEllipse(New SolidBrush(Color.Orange), ptTestLoc.X - iRefPointRadius, ptTestLoc.Y - iRefPointRadius, iRefPointDiameter, iRefPointDiameter)
+                            Using testBrush As New SolidBrush(Color.Orange)
+                                g.FillEllipse(testBrush, ptTestLoc.X - iRefPointRadius, ptTestLoc.Y - iRefPointRadius, iRefPointDiameter, iRefPointDiameter)
+                            End Using
                         End If
                     End If
                 End If
 
 
             End Using
+
+            ' The picture box now holds bmp, so the scroll range below is that of the new size; the
+            ' image it showed is disposed only once replaced, and bmp in turn when the next call has
+            ' drawn its own.
+            thisMap.Image = bmp
+            If imgShown IsNot Nothing Then imgShown.Dispose()
 
             'Set the scroll values to their original values.
             If thisPanel.HorizontalScroll.Maximum <> hMaximum Then
@@ -549,10 +569,6 @@ Public Class MapInformation
             End If
             thisPanel.VerticalScroll.Value = vScrollValue
 
-            ' The picture box now holds bmp; the image it showed is disposed only once replaced, and
-            ' bmp in turn when the next call has drawn its own.
-            thisMap.Image = bmp
-            If imgShown IsNot Nothing Then imgShown.Dispose()
             thisPanel.Invalidate()
 
         Catch ex As Exception

@@ -56,7 +56,9 @@ Public Class MapUtils
         ' If the text size is larger than the layout area, adjust the font size
         While (textSize.Width > layoutArea.Width OrElse textSize.Height > layoutArea.Height) AndAlso adjustedFont.Size > minFontSize
             Dim newSize = adjustedFont.Size - 0.5F ' Decrease font size by 0.5
-            adjustedFont = New Font(adjustedFont.FontFamily, newSize, adjustedFont.Style)
+            Dim smallerFont As New Font(adjustedFont.FontFamily, newSize, adjustedFont.Style)
+            If adjustedFont IsNot font Then adjustedFont.Dispose()
+            adjustedFont = smallerFont
             textSize = g.MeasureString(text, adjustedFont)
         End While
 
