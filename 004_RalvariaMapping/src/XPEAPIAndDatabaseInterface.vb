@@ -27,25 +27,25 @@ Public Class XPEAPIAndDatabaseInterface
     ''' </summary>
     Private Sub LoadLookupLists()
         Dim sErr As String = ""
-        Dim lst As List(Of BaseData) = GetRecordList(Of MapViewData)(sErr)
+        Dim lst As List(Of BaseData) = If(GetRecordList(Of MapViewData)(sErr), New List(Of BaseData))
         lstMapViewData = New List(Of MapViewData)
 
         For Each b As BaseData In lst
             lstMapViewData.Add(b)
         Next
-        For Each p As BaseData In GetRecordList(Of ReaderData)(sErr)
+        For Each p As BaseData In If(GetRecordList(Of ReaderData)(sErr), New List(Of BaseData))
             htAllReaders(p.id) = p
         Next
-        For Each z As BaseData In GetRecordList(Of ZoneData)(sErr)
+        For Each z As BaseData In If(GetRecordList(Of ZoneData)(sErr), New List(Of BaseData))
             htAllZones(z.id) = z
         Next
-        For Each rl As ReaderLocationData In GetRecordList(Of ReaderLocationData)(sErr)
+        For Each rl As ReaderLocationData In If(GetRecordList(Of ReaderLocationData)(sErr), New List(Of BaseData))
             htReaderLocations(rl.reader_id) = rl
         Next
 
         ' UserLastZoneData is read from users_last_zone explicitly, matching the mapping GetRecord
         ' applies to user_occupancy.
-        Dim ut As List(Of BaseData) = GetRecordList(Of UserLastZoneData)(sErr, "users_last_zone")
+        Dim ut As List(Of BaseData) = If(GetRecordList(Of UserLastZoneData)(sErr, "users_last_zone"), New List(Of BaseData))
         For Each ulz As UserLastZoneData In ut
             UpdateUserZone(ulz)
         Next
@@ -70,7 +70,7 @@ Public Class XPEAPIAndDatabaseInterface
     ''' Rejects a null request or an empty query_sql before running anything. Exceptions become
     ''' False with the text in sErr.
     ''' </summary>
-    Public Function GetMapViewSummaryResult(ByRef m As MapViewSummaryData, sErr As String) As Boolean
+    Public Function GetMapViewSummaryResult(ByRef m As MapViewSummaryData, ByRef sErr As String) As Boolean
         Dim bResult As Boolean = True
         If m Is Nothing Then
             sErr = "Empty Summary Request"
@@ -159,8 +159,8 @@ Public Class XPEAPIAndDatabaseInterface
             lst = CType(m_api, IXPressEntryMusterAPI).GetScannedMusterUsers(iSiteID, "", -1, sErr)
         End If
 
-        ' Replaces the cached list used by the per-reader scan counts.
-        lstAllMusterActivities = lst
+        ' Replaces the cached list used by the per-reader scan counts; a failed read leaves it empty.
+        lstAllMusterActivities = If(lst, New List(Of MusterActivityData))
         Return lst
     End Function
 
@@ -314,7 +314,7 @@ Public Class XPEAPIAndDatabaseInterface
                 htAllZones(i) = z
             ElseIf sList = "reader_locations" Then
                 Dim rl As ReaderLocationData = GetRecord(Of ReaderLocationData)(i)
-                htReaderLocations(rl.reader_id) = rl
+                If rl IsNot Nothing Then htReaderLocations(rl.reader_id) = rl
             ElseIf sList = "users_last_zone" Then
                 Dim ulz As UserLastZoneData = GetRecord(Of UserLastZoneData)(i, "users_last_zone")
                 UpdateUserZone(ulz)
@@ -327,7 +327,7 @@ Public Class XPEAPIAndDatabaseInterface
                         Exit For
                     End If
                 Next
-                If b = False Then lstMapViewData.Add(ulz)
+                If b = False AndAlso ulz IsNot Nothing Then lstMapViewData.Add(ulz)
             End If
         Next
 
@@ -340,13 +340,14 @@ Public Class XPEAPIAndDatabaseInterface
                 htAllZones(i) = z
             ElseIf sList = "reader_locations" Then
                 Dim rl As ReaderLocationData = GetRecord(Of ReaderLocationData)(i)
-                htReaderLocations(rl.reader_id) = rl
+                If rl IsNot Nothing Then htReaderLocations(rl.reader_id) = rl
             ElseIf sList = "users_last_zone" Then
                 Dim ulz As UserLastZoneData = GetRecord(Of UserLastZoneData)(i, "users_last_zone")
                 UpdateUserZone(ulz)
             ElseIf sList = "map_views" Then
                 Dim b As Boolean = False
                 Dim ulz As MapViewData = GetRecord(Of MapViewData)(i)
+                If ulz Is Nothing Then Continue For
                 For x As Integer = 0 To lstMapViewData.Count - 1
                     If lstMapViewData(x).id = i Then
                         lstMapViewData(x) = ulz

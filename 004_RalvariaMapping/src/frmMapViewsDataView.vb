@@ -17,7 +17,7 @@ Public Class frmMapViewsDataView
 		Public Property color As Color
 		Public ReadOnly Property name As String
 			Get
-				Return zone.name
+				Return If(m_sNameOverride <> "", m_sNameOverride, zone.name)
 			End Get
 		End Property
 		Public Property zone_occupancy As Integer
@@ -208,7 +208,7 @@ Public Class frmMapViewsDataView
 		olvSummaries.UpdateObject(m)
 	End Sub
 	Private Sub RemoveMapViewSummary(mID As Integer)
-		olvSummaries.RemoveObject(m_htSelecteMapViewObjects(mID))
+		olvSummaries.RemoveObject(m_htSelecteMapViewSummaries(mID))
 	End Sub
 	Private Sub RefreshAllDataViews()
 		For Each obj As MusterReaderDisplayObject In olvMusterReaders.Objects
@@ -238,13 +238,13 @@ Public Class frmMapViewsDataView
 			If sList = "map_view_objects" Then
 				For Each i As Integer In lstInserted
 					Dim m As MapViewObjectData = m_sharedAPI.GetRecord(Of MapViewObjectData)(i, "")
-					If m.map_view_id = m_mapView.id Then
+					If m IsNot Nothing AndAlso m.map_view_id = m_mapView.id Then
 						m_htSelecteMapViewObjects(i) = m
 					End If
 				Next
 				For Each i As Integer In lstupdated
 					Dim m As MapViewObjectData = m_sharedAPI.GetRecord(Of MapViewObjectData)(i, "")
-					If m.map_view_id = m_mapView.id Then
+					If m IsNot Nothing AndAlso m.map_view_id = m_mapView.id Then
 						m_htSelecteMapViewObjects(i) = m
 					End If
 				Next
@@ -257,7 +257,7 @@ Public Class frmMapViewsDataView
 			ElseIf sList = "map_view_summaries" Then
 				For Each i As Integer In lstInserted
 					Dim m As MapViewSummaryData = m_sharedAPI.GetRecord(Of MapViewSummaryData)(i, "")
-					If m.map_view_id = m_mapView.id Then
+					If m IsNot Nothing AndAlso m.map_view_id = m_mapView.id Then
 						m_htSelecteMapViewSummaries(i) = m
 						If m_sharedAPI.GetMapViewSummaryResult(m, sError) Then
 							olvSummaries.AddObject(m)
@@ -266,7 +266,7 @@ Public Class frmMapViewsDataView
 				Next
 				For Each i As Integer In lstupdated
 					Dim m As MapViewSummaryData = m_sharedAPI.GetRecord(Of MapViewSummaryData)(i, "")
-					If m.map_view_id = m_mapView.id Then
+					If m IsNot Nothing AndAlso m.map_view_id = m_mapView.id Then
 						m_htSelecteMapViewSummaries(i) = m
 						If m_sharedAPI.GetMapViewSummaryResult(m, sError) Then
 							UpdateMapViewSummary(m)
@@ -275,15 +275,15 @@ Public Class frmMapViewsDataView
 				Next
 				For Each i As Integer In lstRemoved
 
+					RemoveMapViewSummary(i)
 					If m_htSelecteMapViewSummaries.ContainsKey(i) Then
 						m_htSelecteMapViewSummaries.Remove(i)
 					End If
-					RemoveMapViewSummary(i)
 				Next
 			ElseIf sList = "map_views" Then
 				For Each i As Integer In lstupdated
 					If i = m_mapView.id Then
-						m_mapView = m_sharedAPI.GetRecord(Of MapViewData)(i, "")
+						m_mapView = If(m_sharedAPI.GetRecord(Of MapViewData)(i, ""), m_mapView)
 						Me.Text = m_mapView.name
 					End If
 				Next
