@@ -302,7 +302,7 @@ Public Class XPEAPIAndDatabaseInterface
     ''' <summary>
     ''' Inserted and updated ids for keyed lists both overwrite the cached entry by key. Map views
     ''' are appended on insert only if the id is absent, and replaced on update, or appended if
-    ''' missing.
+    ''' missing. A reader location or map view that can no longer be read is skipped.
     ''' </summary>
     Public Sub ListUpdatedHandler(sList As String, iCount As Integer, lstInserted As List(Of Integer), lstupdated As List(Of Integer), lstRemoved As List(Of Integer))
         For Each i As Integer In lstInserted
