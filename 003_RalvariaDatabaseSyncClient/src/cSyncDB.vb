@@ -239,9 +239,10 @@ Public MustInherit Class cSyncDB
                             SetTableVersion(sTableName, "", m_db, Nothing, Nothing)
 
                             'use create statement as a migration here- do we need alter statements allowed in the tables?
-                            bSuccess = m_db.ExecuteNonQuery(sCreate, sErr, Nothing, Nothing) >= 0
+                            Dim bCreated As Boolean = m_db.ExecuteNonQuery(sCreate, sErr, Nothing, Nothing) >= 0
+                            bSuccess = bSuccess And bCreated
 
-                            If bSuccess Then
+                            If bCreated Then
                                 AddOrUpdateExtendedPropertyDBVersion(sTableName, CStr(iCurrentTableVersion), Nothing, Nothing)
                             End If
 
@@ -298,9 +299,9 @@ Public MustInherit Class cSyncDB
             If bCurrentVersionExists Then
                 ' The row is updated when it was read and inserted otherwise. Zero affected rows
                 ' counts as failure.
-                bSuccess = m_db.ExecuteNonQuery("UPDATE settings SET value = " & GetMigrationVersion() & " WHERE name='db_version'", sErr, Nothing, Nothing) <> 0
+                bSuccess = m_db.ExecuteNonQuery("UPDATE settings SET value = " & GetMigrationVersion() & " WHERE name='db_version'", sErr, Nothing, Nothing) > 0
             Else
-                bSuccess = m_db.ExecuteNonQuery("INSERT INTO settings(name, value) values('db_version', " & GetMigrationVersion() & ")", sErr, Nothing, Nothing) <> 0
+                bSuccess = m_db.ExecuteNonQuery("INSERT INTO settings(name, value) values('db_version', " & GetMigrationVersion() & ")", sErr, Nothing, Nothing) > 0
             End If
         End If
 

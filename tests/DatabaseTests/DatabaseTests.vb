@@ -66,6 +66,15 @@ Public Class DatabaseTests
         Assert.Equal({2, 3}, db.MigrationsRun)
         Assert.Equal(0, CInt(cdb.ExecuteScalarQuery("SELECT COUNT(*) FROM zones", "", Nothing, Nothing, sErr)))
         Assert.Equal("3", CStr(cdb.ExecuteScalarQuery("SELECT value FROM settings WHERE name='db_version'", "", Nothing, Nothing, sErr)))
+
+        ' A failed rebuild (a view holds the name readers; the tables after it still rebuild), then a
+        ' failed version write, each fail the migration and keep the stored version.
+        db.MigrationVersion = 4
+        cdb.ExecuteNonQuery("DROP TABLE readers; CREATE VIEW readers AS SELECT 1 AS id", sErr, Nothing, Nothing)
+        Assert.False(db.InitializeDatabase(sErr))
+        cdb.ExecuteNonQuery("DROP VIEW readers; CREATE TRIGGER keep_version BEFORE UPDATE ON settings BEGIN SELECT RAISE(ABORT, 'read only'); END", sErr, Nothing, Nothing)
+        Assert.False(db.InitializeDatabase(sErr))
+        Assert.Equal("3", CStr(cdb.ExecuteScalarQuery("SELECT value FROM settings WHERE name='db_version'", "", Nothing, Nothing, sErr)))
     End Sub
 
     <Fact>
