@@ -243,7 +243,7 @@ Public MustInherit Class cSyncDB
                             bSuccess = bSuccess And bCreated
 
                             If bCreated Then
-                                AddOrUpdateExtendedPropertyDBVersion(sTableName, CStr(iCurrentTableVersion), Nothing, Nothing)
+                                bSuccess = bSuccess And AddOrUpdateExtendedPropertyDBVersion(sTableName, CStr(iCurrentTableVersion), Nothing, Nothing)
                             End If
 
                         End If
@@ -287,7 +287,7 @@ Public MustInherit Class cSyncDB
                     ' Only tables with a positive attribute version get the property. Others read
                     ' -1 later and are rebuilt on the next migration.
                     If iDBTableVersion > 0 Then
-                        AddOrUpdateExtendedPropertyDBVersion(sTableName, CStr(iDBTableVersion), Nothing, Nothing)
+                        bSuccess = bSuccess And AddOrUpdateExtendedPropertyDBVersion(sTableName, CStr(iDBTableVersion), Nothing, Nothing)
                     End If
                 Next
             End If
@@ -390,10 +390,10 @@ Public MustInherit Class cSyncDB
     End Function
 
     ''' <summary>
-    ''' The property is added when the read gives a negative value and updated otherwise. Errors are
-    ''' swallowed, so the caller cannot tell whether the write happened.
+    ''' The property is added when the read gives a negative value and updated otherwise. A failed
+    ''' write returns False, except on SQLite, which has no such property.
     ''' </summary>
-    Public Sub AddOrUpdateExtendedPropertyDBVersion(sTable As String, propValue As String, conn As DbConnection, trans As DbTransaction)
+    Public Function AddOrUpdateExtendedPropertyDBVersion(sTable As String, propValue As String, conn As DbConnection, trans As DbTransaction) As Boolean
         Dim bConnNew As Boolean = False
 
         Try
@@ -416,6 +416,7 @@ Public MustInherit Class cSyncDB
             End If
             cmd.ExecuteNonQuery()
         Catch ex As Exception
+            Return m_db.GetDBType() = DB_TYPES.SQLITE
         Finally
             If bConnNew AndAlso Not conn Is Nothing Then
                 If conn.State = ConnectionState.Open Then
@@ -425,6 +426,7 @@ Public MustInherit Class cSyncDB
                 conn = Nothing
             End If
         End Try
-    End Sub
+        Return True
+    End Function
 
 End Class

@@ -104,6 +104,13 @@ Public Class SqlServerTests
         Assert.True(db.InitializeDatabase(sErr), sErr)
         Assert.Equal(1, CInt(Scalar(cdb, "SELECT COUNT(*) FROM zones")))
         Assert.Equal("2", CStr(Scalar(cdb, "SELECT value FROM settings WHERE name='db_version'")))
+
+        ' A DBVersion write the server refuses (a trigger in the stand-in's property store) fails the migration.
+        Dim props As New cDb("Data Source=" & m_sDir & "data" & Path.DirectorySeparatorChar & "extended_properties.sqlite", cDb.SQLITE_PROVIDER)
+        Assert.True(props.ExecuteNonQuery("DELETE FROM props WHERE tbl = 'zones'; CREATE TRIGGER refuse BEFORE INSERT ON props BEGIN SELECT RAISE(ABORT, 'permission denied'); END", sErr, Nothing, Nothing) >= 0, sErr)
+        db.MigrationVersion = 3
+        Assert.False(db.InitializeDatabase(sErr))
+        Assert.Equal("2", CStr(Scalar(cdb, "SELECT value FROM settings WHERE name='db_version'")))
     End Sub
 
     <Fact>
