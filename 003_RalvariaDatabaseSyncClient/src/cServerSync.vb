@@ -316,7 +316,7 @@ Public Class cServerSync
             End While
 
         Catch ex As Exception
-            MsgBox("Error accessing database: " & ex.Message)
+            Throw New Exception("Error accessing database: " & ex.Message, ex)
         Finally
             If adapter IsNot Nothing Then
                 adapter.Dispose()
@@ -1102,7 +1102,6 @@ Public Class cServerSync
                         RemoveSentItemsFromQueue(sIDs)
                         RaiseEvent SyncMessage("Successfull Posted Activities to Server", LOG_LEVEL.SYNC)
                     ElseIf InStr(sResult.ToLower, "invalid credential", CompareMethod.Text) >= 1 Then
-                        RemoveSentItemsFromQueue(sIDs)
                         Me.m_sCredential = ""
                         m_bListsAreUpdating = False
                         m_bStartUpdatingLists = False

@@ -134,6 +134,8 @@ Public Class Client
     Public ReadOnly QueueSizes As New Concurrent.ConcurrentQueue(Of Integer)
     Public Connected As Boolean
     Public CredentialRefused As Boolean
+    ''' <summary>Run on the sync thread with each sync message, when set.</summary>
+    Public OnMessage As Action(Of String)
 
     Public Sub New()
         Settings.InitializeSettings(Db.GetDb())
@@ -170,6 +172,7 @@ Public Class Client
 
     Private Sub Sync_SyncMessage(sMsg As String) Handles Sync.SyncMessage
         Messages.Enqueue(sMsg)
+        OnMessage?.Invoke(sMsg)
     End Sub
 
     Private Sub Sync_QueueThreadUpdated(iSize As Integer) Handles Sync.QueueThreadUpdated

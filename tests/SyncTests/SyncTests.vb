@@ -87,6 +87,22 @@ Public Class SyncTests
     End Function
 
     <Fact>
+    Public Async Function ActivitiesRefusedForTheCredentialStayQueued() As Task
+        Await RegisterAndStart()
+        WaitFor(Function() m_client.UpdatesOf("zones").Any(), "the first pass")
+        ' In the next pass, once the lists are in, a request is queued and the credential revoked.
+        m_client.OnMessage = Sub(sMsg)
+                                 If Not sMsg.StartsWith("Extracting All Files") Then Return
+                                 m_client.OnMessage = Nothing
+                                 m_client.Sync.EnqueueRequest(m_client.Db.GetDb(), New TestRequest, Nothing, Nothing, "", Date.UtcNow)
+                                 File.WriteAllText(m_server.Dir & "credentials.txt", "1,REVOKED" & vbCrLf)
+                             End Sub
+        m_client.Sync.SyncNow()
+        WaitFor(Function() m_client.CredentialRefused, "InvalidCredential")
+        Assert.Equal(1, CInt(Scalar(m_client.Db.GetDb(), "SELECT COUNT(*) FROM activity_queue")))
+    End Function
+
+    <Fact>
     Public Async Function ChangedListIsFollowedThroughTheReaderStream() As Task
         Await RegisterAndStart()
         WaitFor(Function() m_client.Connected AndAlso m_client.UpdatesOf("zones").Any(), "the reader stream")
