@@ -584,7 +584,7 @@ Public Class cServerSync
                         Dim sItemID As String = de.Key
                         Dim asdirPaths As String() = Directory.GetFiles(dir & de.Value)
                         For Each oFilename In asdirPaths
-                            Dim sFile As String = oFilename.Substring(oFilename.LastIndexOf("/") + 1)
+                            Dim sFile As String = Path.GetFileName(oFilename)
                             sItemID = sFile.Substring(0, sFile.IndexOf("."))
                             oSaveList.Add(New KeyValuePair(Of String, Byte())(sItemID, IO.File.ReadAllBytes(oFilename)))
 
@@ -732,7 +732,7 @@ Public Class cServerSync
                             If sID = "" Then
                                 InsertGenericRecord(sList, s, DBColIndexesByName, conn, trans, db)
                                 If lstInserted IsNot Nothing Then
-                                    iResult = db.ExecuteScalarQuery("SELECT TOP 1 id FROM " & sList & " ORDER BY id DESC ", "", conn, trans, sErr)
+                                    iResult = If(iIDIndex >= 0 AndAlso s(iIDIndex) <> "", s(iIDIndex), db.ExecuteScalarQuery("SELECT TOP 1 id FROM " & sList & " ORDER BY id DESC ", "", conn, trans, sErr))
                                     If iResult > 0 Then
                                         lstInserted.Add(iResult)
                                     End If

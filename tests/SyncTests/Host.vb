@@ -80,7 +80,8 @@ Public Class StandIn
         ' No websocket_port: the client takes the server's port and HTTPS flag for the reader stream.
         WriteList("reader_profiles", "id,name,json_settings", "1,Default," & B64("{""websocket_ssl"":true}"))
         ' By the CSV rules: 0x2C is a comma, polygon_json is Base64, and the short last row is skipped.
-        WriteList("users", "id,first_name,last_name,picture", "7,Ann,Lee,users_pictures/7.png")
+        ' Users out of id order: user 7's picture must still reach user 7.
+        WriteList("users", "id,first_name,last_name,picture", "9,Bo,Ray,", "7,Ann,Lee,users_pictures/7.png")
         Directory.CreateDirectory(Dir & "users_pictures")
         File.WriteAllBytes(Dir & "users_pictures/7.png", {1, 2, 3})
         WriteList("zones", "id,name,polygon_json,map_id,deleted_at", "1,Gate0x2C North," & B64("[[1,2]]") & ",4,", "2,Yard,,4,", "3,Dock,,4,", "9,short row")
