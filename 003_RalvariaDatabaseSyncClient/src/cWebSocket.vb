@@ -122,9 +122,9 @@ Public Class cWebSocket
                         End SyncLock
                     End If
 
-                Else
-                    ' While not connected, every tick tears down and recreates the thread,
-                    ' including one still opening its connection.
+                ElseIf ws Is Nothing OrElse ws.State <> WebSocket4Net.WebSocketState.Connecting Then
+                    ' While not connected, every tick tears down and recreates the thread, but
+                    ' leaves one still opening its connection.
                     CreateReaderStreamThread()
                     StartReaderStream()
                 End If

@@ -1,3 +1,5 @@
+Imports System.Net
+Imports System.Net.Sockets
 Imports System.Reflection
 Imports System.Security.Cryptography
 
@@ -59,5 +61,40 @@ Public Class RuleTests
         Assert.True(LoadReaderProfileFromDB(db, m_settings, Nothing, Nothing, sErr), sErr)
         Assert.Equal(6123, m_settings.WebSocketPort)
         Assert.False(m_settings.SSLWebSocket)
+    End Sub
+
+    <Fact>
+    Public Sub ReaderStreamWaitsForASlowHandshake()
+        ' The server answers each handshake after 7 seconds, longer than the watchdog's 5-second period.
+        Dim l As New TcpListener(IPAddress.Loopback, 0)
+        l.Start()
+        Task.Run(Sub()
+                     Do
+                         Dim c = l.AcceptTcpClient()
+                         Task.Run(Sub()
+                                      Try
+                                          Dim st = c.GetStream(), r As New StreamReader(st), sKey As String = ""
+                                          Dim sLine As String = r.ReadLine()
+                                          Do Until sLine = ""
+                                              If sLine.StartsWith("Sec-WebSocket-Key:") Then sKey = sLine.Substring(18).Trim()
+                                              sLine = r.ReadLine()
+                                          Loop
+                                          Threading.Thread.Sleep(7000)
+                                          Dim sAccept = Convert.ToBase64String(SHA1.Create().ComputeHash(Text.Encoding.ASCII.GetBytes(sKey & "258EAFA5-E914-47DA-95CA-C5AB0DC85B11")))
+                                          Dim ab = Text.Encoding.ASCII.GetBytes("HTTP/1.1 101 Switching Protocols" & vbCrLf & "Upgrade: websocket" & vbCrLf & "Connection: Upgrade" & vbCrLf & "Sec-WebSocket-Accept: " & sAccept & vbCrLf & vbCrLf)
+                                          st.Write(ab, 0, ab.Length)
+                                      Catch ex As IOException
+                                      End Try
+                                  End Sub)
+                     Loop
+                 End Sub)
+        Dim ws As New cWebSocket("127.0.0.1", "1", "g", CType(l.LocalEndpoint, IPEndPoint).Port, False)
+        Try
+            WaitFor(Function() ws.Connected, "the slow handshake", 25)
+        Finally
+            ws.StopCheckerTimer()
+            ws.AbortReaderStream()
+            l.Stop()
+        End Try
     End Sub
 End Class
