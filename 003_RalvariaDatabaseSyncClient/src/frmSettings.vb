@@ -351,7 +351,7 @@ Public Class frmSettings
     Public Async Function GetCredential(sLogin As String, sPass As String, sReaderName As String, sGUID As String) As Task(Of String)
         Dim sResponse As String = ""
         Dim sAddr = $"/reader_setup/"
-        Dim sBody = $"badge_no={sLogin}&pass={sPass}&guid={sGUID}&name={sReaderName}"
+        Dim sBody = $"badge_no={Uri.EscapeDataString(sLogin)}&pass={Uri.EscapeDataString(sPass)}&guid={Uri.EscapeDataString(sGUID)}&name={Uri.EscapeDataString(sReaderName)}"
         Try
             sResponse = Await g_HttpClient.HttpPost(buildURI() & sAddr, sBody, True)
             If sResponse.ToLower.Contains("success") = True Then

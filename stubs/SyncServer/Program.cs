@@ -19,7 +19,7 @@
 //                     ("&request=...&reader_id=...&timestamp=...&message_content=...").
 //
 // Endpoints: GET / ; POST /reader_setup/ ; POST /all_lists ; POST /activities ; websocket /reader_stream?guid=
-// Posted bodies are read raw (not form-decoded), as the client signs them.
+// The /reader_setup/ form is decoded; the other posted bodies are read raw (not form-decoded), as the client signs them.
 using System.Globalization;
 using System.Net.WebSockets;
 using System.Security.Cryptography;
@@ -41,8 +41,8 @@ app.MapGet("/", () => "Sync server stand-in");
 app.MapPost("/reader_setup", async (HttpContext ctx) =>
 {
     string body = "&" + await ReadBody(ctx);
-    string badge = ParseUrl(body, "badge_no"), pass = ParseUrl(body, "pass");
-    string guid = ParseUrl(body, "guid"), name = ParseUrl(body, "name");
+    string badge = FormValue(body, "badge_no"), pass = FormValue(body, "pass");
+    string guid = FormValue(body, "guid"), name = FormValue(body, "name");
     bool known = ReadCsv(Path.Combine(dataDir, "logins.csv")).Rows.Any(r => r.Length >= 2 && r[0] == badge && r[1] == pass);
     if (!known) return Results.Text("login failed: badge_no or pass not accepted");
     if (guid == "") return Results.Text("guid missing");
@@ -174,6 +174,9 @@ static string ParseUrl(string url, string section)
     int end = url.IndexOf('&', start);
     return end < 0 ? url.Substring(start) : url.Substring(start, end - start);
 }
+
+// A form field's value, decoded as a server decodes an application/x-www-form-urlencoded body.
+static string FormValue(string body, string name) => System.Net.WebUtility.UrlDecode(ParseUrl(body, name));
 
 // As modVersions.GenerateHash: Base64 of the MD5 of the UTF-16 (little-endian) text.
 static string GenerateHash(string text) => Convert.ToBase64String(MD5.HashData(Encoding.Unicode.GetBytes(text)));

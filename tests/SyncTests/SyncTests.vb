@@ -31,6 +31,10 @@ Public Class SyncTests
         Assert.Equal(m_server.Port, m_client.Settings.ServerPort)
         Assert.False(m_client.Settings.UseHttps)
         Assert.Equal(m_client.ReaderGuid, m_client.Settings.ReaderGuid)
+
+        ' The form's values reach the server as typed, whatever characters they hold.
+        File.AppendAllText(m_server.Dir & "logins.csv", "admin,p&ss=1+2" & vbCrLf)
+        Assert.Contains("success", Await m_client.Register(m_server, "p&ss=1+2"))
     End Function
 
     <Fact>
