@@ -37,6 +37,7 @@ Public Class frmSettings
         m_sCredential = m_Settings.Credential
         m_sReaderName = m_Settings.ReaderName
         m_bXPTrack = bXPTrack
+        m_bDataReset = False
 
         ' A machine ID is derived only when none is stored, so a saved GUID is kept even if the
         ' hardware changes. The SHA-256 of processor ID plus baseboard serial gives 64 hex
@@ -268,6 +269,7 @@ Public Class frmSettings
                     Next
                     ' reset settings
                     dbTrans.Commit()
+                    m_bDataReset = True
                     Dim settings As New cSettings
                     settings.InitializeSettings(m_DB.GetDb)
                     settings.ServerAddress = ""
