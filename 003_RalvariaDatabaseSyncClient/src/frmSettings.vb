@@ -173,7 +173,7 @@ Public Class frmSettings
             For Each queryObj As ManagementObject In searcher.Get()
                 ' The IDs of all processors are joined in enumeration order, so a multi-socket
                 ' machine hashes a longer input.
-                processorId += queryObj("ProcessorId").ToString()
+                processorId += queryObj("ProcessorId")?.ToString()
             Next
         End Using
         Return processorId
@@ -184,7 +184,7 @@ Public Class frmSettings
         'https://www.devx.com/vb/machine-id-compatibility-issues/
         Using searcher As New ManagementObjectSearcher("SELECT * FROM Win32_BaseBoard")
             For Each queryObj As ManagementObject In searcher.Get()
-                motherboardID += queryObj("SerialNumber").ToString()
+                motherboardID += queryObj("SerialNumber")?.ToString()
             Next
         End Using
         Return motherboardID
