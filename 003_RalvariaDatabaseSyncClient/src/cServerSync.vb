@@ -1047,6 +1047,9 @@ Public Class cServerSync
                 Exit Do
             End If
 
+            ' Each pass takes the stored credential, so a registration made in the settings dialog
+            ' while this thread runs is used, and a reset's cleared one stops the sync.
+            m_sCredential = m_settings.Credential
             If String.IsNullOrEmpty(m_sCredential) Then
                 RaiseEvent SyncMessage("Credential does not exist.  Please reauthenticate to server.", LOG_LEVEL.ERROR)
                 m_bListsAreUpdating = False

@@ -91,6 +91,20 @@ Public Class SyncTests
     End Function
 
     <Fact>
+    Public Async Function ARegistrationMadeWhileSyncingIsUsedByTheNextPass() As Task
+        Await RegisterAndStart()
+        WaitFor(Function() m_client.UpdatesOf("zones").Any(), "the first pass")
+        ' Registering again (as after a reset) gives a new credential and revokes the old one.
+        Assert.Contains("success", Await m_client.Register(m_server, "secret"))
+        Dim iSeen As Integer = m_client.Updates.Count
+        m_server.WriteList("zones", "id,name,polygon_json,map_id,deleted_at", "2,Yard East,,4,")
+        m_client.Sync.SyncNow()
+        WaitFor(Function() m_client.UpdatesOf("zones", iSeen).Any() OrElse m_client.CredentialRefused, "the next pass")
+        Assert.False(m_client.CredentialRefused)
+        Assert.NotEqual("", m_client.Settings.Credential)
+    End Function
+
+    <Fact>
     Public Async Function ActivitiesRefusedForTheCredentialStayQueued() As Task
         Await RegisterAndStart()
         WaitFor(Function() m_client.UpdatesOf("zones").Any(), "the first pass")
