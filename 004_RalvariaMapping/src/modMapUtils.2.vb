@@ -80,8 +80,9 @@ Public Module modMapUtils
     End Function
 
     Public Function GeoToImage(ByVal transform As (Double, Double, Double, Double, Double, Double), ByVal geoPoint As GeoCoordinate) As Point
-        Dim imageX As Double = (transform.Item5 * (geoPoint.Latitude - transform.Item3) - transform.Item2 * (geoPoint.Longitude - transform.Item6)) / (transform.Item1 * transform.Item5 - transform.Item2 * transform.Item4)
-        Dim imageY As Double = (transform.Item1 * (geoPoint.Longitude - transform.Item6) - transform.Item4 * (geoPoint.Latitude - transform.Item3)) / (transform.Item1 * transform.Item5 - transform.Item2 * transform.Item4)
+        Dim determinant As Double = transform.Item1 * transform.Item5 - transform.Item2 * transform.Item4
+        Dim imageX As Double = (transform.Item5 * (geoPoint.Latitude - transform.Item3) - transform.Item2 * (geoPoint.Longitude - transform.Item6)) / determinant
+        Dim imageY As Double = (transform.Item1 * (geoPoint.Longitude - transform.Item6) - transform.Item4 * (geoPoint.Latitude - transform.Item3)) / determinant
         Return New Point(CInt(imageX), CInt(imageY))
     End Function
 
