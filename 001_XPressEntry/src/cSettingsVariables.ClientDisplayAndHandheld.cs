@@ -1,6 +1,5 @@
 using System;
 using System.Reflection;
-using Microsoft.VisualBasic.CompilerServices;
 
 
 namespace XPressEntry
@@ -15,7 +14,7 @@ namespace XPressEntry
 			}
 			set
 			{
-				string objectName = Conversions.ToString(FixMethodName(MethodBase.GetCurrentMethod().Name));
+				string objectName = FixMethodName(MethodBase.GetCurrentMethod().Name);
 				this.SetChanged(objectName, value, this._iSendEmailIfNotSeen);
 				this._iSendEmailIfNotSeen = value;
 			}
@@ -29,7 +28,7 @@ namespace XPressEntry
 			}
 			set
 			{
-				string objectName = Conversions.ToString(FixMethodName(MethodBase.GetCurrentMethod().Name));
+				string objectName = FixMethodName(MethodBase.GetCurrentMethod().Name);
 				this.SetChanged(objectName, value, this._dataManagerFolder);
 				this._dataManagerFolder = value;
 			}
@@ -43,7 +42,7 @@ namespace XPressEntry
 			}
 			set
 			{
-				string objectName = Conversions.ToString(FixMethodName(MethodBase.GetCurrentMethod().Name));
+				string objectName = FixMethodName(MethodBase.GetCurrentMethod().Name);
 				this.SetChanged(objectName, value, this._updatedDefaultReportLocation);
 				this._updatedDefaultReportLocation = value;
 			}
@@ -57,7 +56,7 @@ namespace XPressEntry
 			}
 			set
 			{
-				string objectName = Conversions.ToString(FixMethodName(MethodBase.GetCurrentMethod().Name));
+				string objectName = FixMethodName(MethodBase.GetCurrentMethod().Name);
 				this.SetChanged(objectName, value, this._updatedDefaultReportFilesLocation);
 				this._updatedDefaultReportFilesLocation = value;
 			}
@@ -71,7 +70,7 @@ namespace XPressEntry
 			}
 			set
 			{
-				string objectName = Conversions.ToString(FixMethodName(MethodBase.GetCurrentMethod().Name));
+				string objectName = FixMethodName(MethodBase.GetCurrentMethod().Name);
 				this.SetChanged(objectName, value, this._thumbnailQuality);
 				this._thumbnailQuality = value;
 			}
@@ -85,7 +84,7 @@ namespace XPressEntry
 			}
 			set
 			{
-				string objectName = Conversions.ToString(FixMethodName(MethodBase.GetCurrentMethod().Name));
+				string objectName = FixMethodName(MethodBase.GetCurrentMethod().Name);
 				this.SetChanged(objectName, value, this._thumbnailSize);
 				this._thumbnailSize = value;
 			}
@@ -99,7 +98,7 @@ namespace XPressEntry
 			}
 			set
 			{
-				string objectName = Conversions.ToString(FixMethodName(MethodBase.GetCurrentMethod().Name));
+				string objectName = FixMethodName(MethodBase.GetCurrentMethod().Name);
 				this.SetChanged(objectName, value, this._handheldSetupNumberDevices);
 				this._handheldSetupNumberDevices = value;
 			}
@@ -113,7 +112,7 @@ namespace XPressEntry
 			}
 			set
 			{
-				string objectName = Conversions.ToString(FixMethodName(MethodBase.GetCurrentMethod().Name));
+				string objectName = FixMethodName(MethodBase.GetCurrentMethod().Name);
 				this.SetChanged(objectName, value, this._handheldSetupPrefixName);
 				this._handheldSetupPrefixName = value;
 			}
@@ -127,7 +126,7 @@ namespace XPressEntry
 			}
 			set
 			{
-				string objectName = Conversions.ToString(FixMethodName(MethodBase.GetCurrentMethod().Name));
+				string objectName = FixMethodName(MethodBase.GetCurrentMethod().Name);
 				this.SetChanged(objectName, value, this._handheldSetupAutoCreateDoors);
 				this._handheldSetupAutoCreateDoors = value;
 			}
@@ -141,7 +140,7 @@ namespace XPressEntry
 			}
 			set
 			{
-				string objectName = Conversions.ToString(FixMethodName(MethodBase.GetCurrentMethod().Name));
+				string objectName = FixMethodName(MethodBase.GetCurrentMethod().Name);
 				this.SetChanged(objectName, value, this._handheldSetupRegistrationExpires);
 				this._handheldSetupRegistrationExpires = value;
 			}
@@ -155,7 +154,7 @@ namespace XPressEntry
 			}
 			set
 			{
-				string objectName = Conversions.ToString(FixMethodName(MethodBase.GetCurrentMethod().Name));
+				string objectName = FixMethodName(MethodBase.GetCurrentMethod().Name);
 				this.SetChanged(objectName, value, this._handheldSetupReaderProfileID);
 				this._handheldSetupReaderProfileID = value;
 			}
@@ -169,7 +168,7 @@ namespace XPressEntry
 			}
 			set
 			{
-				string objectName = Conversions.ToString(FixMethodName(MethodBase.GetCurrentMethod().Name));
+				string objectName = FixMethodName(MethodBase.GetCurrentMethod().Name);
 				this.SetChanged(objectName, value, this._serverHostName);
 				this._serverHostName = value;
 			}
@@ -183,7 +182,7 @@ namespace XPressEntry
 			}
 			set
 			{
-				string objectName = Conversions.ToString(FixMethodName(MethodBase.GetCurrentMethod().Name));
+				string objectName = FixMethodName(MethodBase.GetCurrentMethod().Name);
 				this.SetChanged(objectName, value, this._disableLessSecureRegistration);
 				this._disableLessSecureRegistration = value;
 			}
@@ -197,7 +196,7 @@ namespace XPressEntry
 			}
 			set
 			{
-				string objectName = Conversions.ToString(FixMethodName(MethodBase.GetCurrentMethod().Name));
+				string objectName = FixMethodName(MethodBase.GetCurrentMethod().Name);
 				this.SetChanged(objectName, value, this._showReaderMerging);
 				this._showReaderMerging = value;
 			}
@@ -211,7 +210,7 @@ namespace XPressEntry
 			}
 			set
 			{
-				string objectName = Conversions.ToString(FixMethodName(MethodBase.GetCurrentMethod().Name));
+				string objectName = FixMethodName(MethodBase.GetCurrentMethod().Name);
 				this.SetChanged(objectName, value, this._showIDScanOptions);
 				this._showIDScanOptions = value;
 			}
@@ -225,7 +224,7 @@ namespace XPressEntry
 			}
 			set
 			{
-				string objectName = Conversions.ToString(FixMethodName(MethodBase.GetCurrentMethod().Name));
+				string objectName = FixMethodName(MethodBase.GetCurrentMethod().Name);
 				this.SetChanged(objectName, value, this._showReaderTimezones);
 				this._showReaderTimezones = value;
 			}
@@ -239,7 +238,7 @@ namespace XPressEntry
 			}
 			set
 			{
-				string objectName = Conversions.ToString(FixMethodName(MethodBase.GetCurrentMethod().Name));
+				string objectName = FixMethodName(MethodBase.GetCurrentMethod().Name);
 				this.SetChanged(objectName, value, this._showRFID);
 				this._showRFID = value;
 			}
@@ -253,7 +252,7 @@ namespace XPressEntry
 			}
 			set
 			{
-				string objectName = Conversions.ToString(FixMethodName(MethodBase.GetCurrentMethod().Name));
+				string objectName = FixMethodName(MethodBase.GetCurrentMethod().Name);
 				this.SetChanged(objectName, value, this._showTimezones);
 				this._showTimezones = value;
 			}
@@ -267,7 +266,7 @@ namespace XPressEntry
 			}
 			set
 			{
-				string objectName = Conversions.ToString(FixMethodName(MethodBase.GetCurrentMethod().Name));
+				string objectName = FixMethodName(MethodBase.GetCurrentMethod().Name);
 				this.SetChanged(objectName, value, this._showHolidays);
 				this._showHolidays = value;
 			}
@@ -281,7 +280,7 @@ namespace XPressEntry
 			}
 			set
 			{
-				string objectName = Conversions.ToString(FixMethodName(MethodBase.GetCurrentMethod().Name));
+				string objectName = FixMethodName(MethodBase.GetCurrentMethod().Name);
 				this.SetChanged(objectName, value, this._showPreRegistration);
 				this._showPreRegistration = value;
 			}
@@ -295,7 +294,7 @@ namespace XPressEntry
 			}
 			set
 			{
-				string objectName = Conversions.ToString(FixMethodName(MethodBase.GetCurrentMethod().Name));
+				string objectName = FixMethodName(MethodBase.GetCurrentMethod().Name);
 				this.SetChanged(objectName, value, this._showBadgeLayouts);
 				this._showBadgeLayouts = value;
 			}
@@ -309,7 +308,7 @@ namespace XPressEntry
 			}
 			set
 			{
-				string objectName = Conversions.ToString(FixMethodName(MethodBase.GetCurrentMethod().Name));
+				string objectName = FixMethodName(MethodBase.GetCurrentMethod().Name);
 				this.SetChanged(objectName, value, this._showMusterSites);
 				this._showMusterSites = value;
 			}
@@ -323,7 +322,7 @@ namespace XPressEntry
 			}
 			set
 			{
-				string objectName = Conversions.ToString(FixMethodName(MethodBase.GetCurrentMethod().Name));
+				string objectName = FixMethodName(MethodBase.GetCurrentMethod().Name);
 				this.SetChanged(objectName, value, this._showMaps);
 				this._showMaps = value;
 			}
@@ -337,7 +336,7 @@ namespace XPressEntry
 			}
 			set
 			{
-				string objectName = Conversions.ToString(FixMethodName(MethodBase.GetCurrentMethod().Name));
+				string objectName = FixMethodName(MethodBase.GetCurrentMethod().Name);
 				this.SetChanged(objectName, value, this._onlyShowUsersToNonAdmin);
 				this._onlyShowUsersToNonAdmin = value;
 			}
@@ -351,7 +350,7 @@ namespace XPressEntry
 			}
 			set
 			{
-				string objectName = Conversions.ToString(FixMethodName(MethodBase.GetCurrentMethod().Name));
+				string objectName = FixMethodName(MethodBase.GetCurrentMethod().Name);
 				this.SetChanged(objectName, value, this._timestampDisplayFormat);
 				this._timestampDisplayFormat = value;
 			}
@@ -365,7 +364,7 @@ namespace XPressEntry
 			}
 			set
 			{
-				string objectName = Conversions.ToString(FixMethodName(MethodBase.GetCurrentMethod().Name));
+				string objectName = FixMethodName(MethodBase.GetCurrentMethod().Name);
 				this.SetChanged(objectName, value, this._ShowAndSortByLastReaderScan);
 				this._ShowAndSortByLastReaderScan = value;
 			}

@@ -226,7 +226,7 @@ namespace XPressEntry
             }
             set
             {
-                string sChangedVar = Conversions.ToString(FixMethodName(System.Reflection.MethodInfo.GetCurrentMethod().Name));
+                string sChangedVar = FixMethodName(System.Reflection.MethodInfo.GetCurrentMethod().Name);
                 SetChanged(sChangedVar, value, _bAllowEditingExternalData);
                 _bAllowEditingExternalData = value;
             }
@@ -240,7 +240,7 @@ namespace XPressEntry
             }
             set
             {
-                string sChangedVar = Conversions.ToString(FixMethodName(System.Reflection.MethodInfo.GetCurrentMethod().Name));
+                string sChangedVar = FixMethodName(System.Reflection.MethodInfo.GetCurrentMethod().Name);
                 SetChanged(sChangedVar, value, _sDatabaseName);
                 _sDatabaseName = value;
             }
@@ -254,7 +254,7 @@ namespace XPressEntry
             }
             set
             {
-                string sChangedVar = Conversions.ToString(FixMethodName(System.Reflection.MethodInfo.GetCurrentMethod().Name));
+                string sChangedVar = FixMethodName(System.Reflection.MethodInfo.GetCurrentMethod().Name);
                 SetChanged(sChangedVar, value, _sWebPath);
                 _sWebPath = value;
             }
@@ -268,7 +268,7 @@ namespace XPressEntry
             }
             set
             {
-                string sChangedVar = Conversions.ToString(FixMethodName(System.Reflection.MethodInfo.GetCurrentMethod().Name));
+                string sChangedVar = FixMethodName(System.Reflection.MethodInfo.GetCurrentMethod().Name);
                 SetChanged(sChangedVar, value, _bNginxEasySetup);
                 _bNginxEasySetup = value;
             }
@@ -282,7 +282,7 @@ namespace XPressEntry
             }
             set
             {
-                string sChangedVar = Conversions.ToString(FixMethodName(System.Reflection.MethodInfo.GetCurrentMethod().Name));
+                string sChangedVar = FixMethodName(System.Reflection.MethodInfo.GetCurrentMethod().Name);
                 SetChanged(sChangedVar, value, _bNginxAllowHttp);
                 _bNginxAllowHttp = value;
             }
@@ -296,7 +296,7 @@ namespace XPressEntry
             }
             set
             {
-                string sChangedVar = Conversions.ToString(FixMethodName(System.Reflection.MethodInfo.GetCurrentMethod().Name));
+                string sChangedVar = FixMethodName(System.Reflection.MethodInfo.GetCurrentMethod().Name);
                 SetChanged(sChangedVar, value, _iNginxHttpPort);
                 _iNginxHttpPort = value;
             }
@@ -310,7 +310,7 @@ namespace XPressEntry
             }
             set
             {
-                string sChangedVar = Conversions.ToString(FixMethodName(System.Reflection.MethodInfo.GetCurrentMethod().Name));
+                string sChangedVar = FixMethodName(System.Reflection.MethodInfo.GetCurrentMethod().Name);
                 SetChanged(sChangedVar, value, _bNginxUseHttps);
                 _bNginxUseHttps = value;
             }
@@ -324,7 +324,7 @@ namespace XPressEntry
             }
             set
             {
-                string sChangedVar = Conversions.ToString(FixMethodName(System.Reflection.MethodInfo.GetCurrentMethod().Name));
+                string sChangedVar = FixMethodName(System.Reflection.MethodInfo.GetCurrentMethod().Name);
                 SetChanged(sChangedVar, value, _iNginxHttpsPort);
                 _iNginxHttpsPort = value;
             }
@@ -338,7 +338,7 @@ namespace XPressEntry
             }
             set
             {
-                string sChangedVar = Conversions.ToString(FixMethodName(System.Reflection.MethodInfo.GetCurrentMethod().Name));
+                string sChangedVar = FixMethodName(System.Reflection.MethodInfo.GetCurrentMethod().Name);
                 SetChanged(sChangedVar, value, _sNginxCertificatePath);
                 _sNginxCertificatePath = value;
             }
@@ -352,7 +352,7 @@ namespace XPressEntry
             }
             set
             {
-                string sChangedVar = Conversions.ToString(FixMethodName(System.Reflection.MethodInfo.GetCurrentMethod().Name));
+                string sChangedVar = FixMethodName(System.Reflection.MethodInfo.GetCurrentMethod().Name);
                 SetChanged(sChangedVar, value, _sNginxCertificateKeyPath);
                 _sNginxCertificateKeyPath = value;
             }
@@ -366,7 +366,7 @@ namespace XPressEntry
             }
             set
             {
-                string sChangedVar = Conversions.ToString(FixMethodName(System.Reflection.MethodInfo.GetCurrentMethod().Name));
+                string sChangedVar = FixMethodName(System.Reflection.MethodInfo.GetCurrentMethod().Name);
                 SetChanged(sChangedVar, value, _iDBVersion);
                 _iDBVersion = value;
             }
@@ -380,7 +380,7 @@ namespace XPressEntry
             }
             set
             {
-                string sChangedVar = Conversions.ToString(FixMethodName(System.Reflection.MethodInfo.GetCurrentMethod().Name));
+                string sChangedVar = FixMethodName(System.Reflection.MethodInfo.GetCurrentMethod().Name);
                 SetChanged(sChangedVar, value, _wiegandFormatData);
                 _wiegandFormatData = value;
             }
@@ -394,7 +394,7 @@ namespace XPressEntry
             }
             set
             {
-                string sChangedVar = Conversions.ToString(FixMethodName(System.Reflection.MethodInfo.GetCurrentMethod().Name));
+                string sChangedVar = FixMethodName(System.Reflection.MethodInfo.GetCurrentMethod().Name);
                 SetChanged(sChangedVar, value, _processAlphaNumericalBadge);
                 _processAlphaNumericalBadge = value;
             }
@@ -408,7 +408,7 @@ namespace XPressEntry
             }
             set
             {
-                string sChangedVar = Conversions.ToString(FixMethodName(System.Reflection.MethodInfo.GetCurrentMethod().Name));
+                string sChangedVar = FixMethodName(System.Reflection.MethodInfo.GetCurrentMethod().Name);
                 SetChanged(sChangedVar, value, _autoPrintOnEnroll);
                 _autoPrintOnEnroll = value;
             }
@@ -422,7 +422,7 @@ namespace XPressEntry
             }
             set
             {
-                string sChangedVar = Conversions.ToString(FixMethodName(System.Reflection.MethodInfo.GetCurrentMethod().Name));
+                string sChangedVar = FixMethodName(System.Reflection.MethodInfo.GetCurrentMethod().Name);
                 SetChanged(sChangedVar, value, _autoGenerateOff);
                 _autoGenerateOff = value;
             }
@@ -436,7 +436,7 @@ namespace XPressEntry
             }
             set
             {
-                string sChangedVar = Conversions.ToString(FixMethodName(System.Reflection.MethodInfo.GetCurrentMethod().Name));
+                string sChangedVar = FixMethodName(System.Reflection.MethodInfo.GetCurrentMethod().Name);
                 SetChanged(sChangedVar, value, _autoIncrementBadge);
                 _autoIncrementBadge = value;
             }
@@ -450,7 +450,7 @@ namespace XPressEntry
             }
             set
             {
-                string sChangedVar = Conversions.ToString(FixMethodName(System.Reflection.MethodInfo.GetCurrentMethod().Name));
+                string sChangedVar = FixMethodName(System.Reflection.MethodInfo.GetCurrentMethod().Name);
                 SetChanged(sChangedVar, value, _autoGenerateDecimal);
                 _autoGenerateDecimal = value;
             }
@@ -464,7 +464,7 @@ namespace XPressEntry
             }
             set
             {
-                string sChangedVar = Conversions.ToString(FixMethodName(System.Reflection.MethodInfo.GetCurrentMethod().Name));
+                string sChangedVar = FixMethodName(System.Reflection.MethodInfo.GetCurrentMethod().Name);
                 SetChanged(sChangedVar, value, _autoGenerateHex);
                 _autoGenerateHex = value;
             }
@@ -478,7 +478,7 @@ namespace XPressEntry
             }
             set
             {
-                string sChangedVar = Conversions.ToString(FixMethodName(System.Reflection.MethodInfo.GetCurrentMethod().Name));
+                string sChangedVar = FixMethodName(System.Reflection.MethodInfo.GetCurrentMethod().Name);
                 SetChanged(sChangedVar, value, _autoGenerateMin);
                 _autoGenerateMin = value;
             }
@@ -492,7 +492,7 @@ namespace XPressEntry
             }
             set
             {
-                string sChangedVar = Conversions.ToString(FixMethodName(System.Reflection.MethodInfo.GetCurrentMethod().Name));
+                string sChangedVar = FixMethodName(System.Reflection.MethodInfo.GetCurrentMethod().Name);
                 SetChanged(sChangedVar, value, _autoGenerateMax);
                 _autoGenerateMax = value;
             }
@@ -506,7 +506,7 @@ namespace XPressEntry
             }
             set
             {
-                string sChangedVar = Conversions.ToString(FixMethodName(System.Reflection.MethodInfo.GetCurrentMethod().Name));
+                string sChangedVar = FixMethodName(System.Reflection.MethodInfo.GetCurrentMethod().Name);
                 SetChanged(sChangedVar, value, _xPressEntryServerPort);
                 _xPressEntryServerPort = value;
             }
