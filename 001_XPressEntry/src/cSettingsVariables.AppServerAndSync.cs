@@ -14,7 +14,7 @@ namespace XPressEntry
             set
             {
                 string strKey = FixMethodName(System.Reflection.MethodBase.GetCurrentMethod().Name);
-                SetChanged(strKey, (object)value, (object)this._xPressEntryServerSSLPort);
+                SetChanged(strKey, value, this._xPressEntryServerSSLPort);
                 _xPressEntryServerSSLPort = value;
             }
         }
@@ -29,7 +29,7 @@ namespace XPressEntry
             set
             {
                 string strKey = FixMethodName(System.Reflection.MethodBase.GetCurrentMethod().Name);
-                SetChanged(strKey, (object)value, (object)this._WebSocketPushInterval);
+                SetChanged(strKey, value, this._WebSocketPushInterval);
                 _WebSocketPushInterval = value;
             }
         }
@@ -44,7 +44,7 @@ namespace XPressEntry
             set
             {
                 string strKey = FixMethodName(System.Reflection.MethodBase.GetCurrentMethod().Name);
-                SetChanged(strKey, (object)value, (object)this._SSLCertThumbprint);
+                SetChanged(strKey, value, this._SSLCertThumbprint);
                 _SSLCertThumbprint = value;
             }
         }
@@ -59,7 +59,7 @@ namespace XPressEntry
             set
             {
                 string strKey = FixMethodName(System.Reflection.MethodBase.GetCurrentMethod().Name);
-                SetChanged(strKey, (object)value, (object)this._WebSocketSSL);
+                SetChanged(strKey, value, this._WebSocketSSL);
                 _WebSocketSSL = value;
             }
         }
@@ -74,7 +74,7 @@ namespace XPressEntry
             set
             {
                 string strKey = FixMethodName(System.Reflection.MethodBase.GetCurrentMethod().Name);
-                SetChanged(strKey, (object)value, (object)this._sSLEnabled);
+                SetChanged(strKey, value, this._sSLEnabled);
                 _sSLEnabled = value;
             }
         }
@@ -89,7 +89,7 @@ namespace XPressEntry
             set
             {
                 string strKey = FixMethodName(System.Reflection.MethodBase.GetCurrentMethod().Name);
-                SetChanged(strKey, (object)value, (object)this._allowHTTPWhileSSL);
+                SetChanged(strKey, value, this._allowHTTPWhileSSL);
                 _allowHTTPWhileSSL = value;
             }
         }
@@ -104,7 +104,7 @@ namespace XPressEntry
             set
             {
                 string strKey = FixMethodName(System.Reflection.MethodBase.GetCurrentMethod().Name);
-                SetChanged(strKey, (object)value, (object)this._UseLegacyHTTPServer);
+                SetChanged(strKey, value, this._UseLegacyHTTPServer);
                 _UseLegacyHTTPServer = value;
             }
         }
@@ -119,7 +119,7 @@ namespace XPressEntry
             set
             {
                 string strKey = FixMethodName(System.Reflection.MethodBase.GetCurrentMethod().Name);
-                SetChanged(strKey, (object)value, (object)this._webOccupancyPort);
+                SetChanged(strKey, value, this._webOccupancyPort);
                 _webOccupancyPort = value;
             }
         }
@@ -134,7 +134,7 @@ namespace XPressEntry
             set
             {
                 string strKey = FixMethodName(System.Reflection.MethodBase.GetCurrentMethod().Name);
-                SetChanged(strKey, (object)value, (object)this._userFieldsNotToSync);
+                SetChanged(strKey, value, this._userFieldsNotToSync);
                 _userFieldsNotToSync = value;
             }
         }
@@ -149,7 +149,7 @@ namespace XPressEntry
             set
             {
                 string strKey = FixMethodName(System.Reflection.MethodBase.GetCurrentMethod().Name);
-                SetChanged(strKey, (object)value, (object)this._limit);
+                SetChanged(strKey, value, this._limit);
                 _limit = value;
             }
         }
@@ -164,7 +164,7 @@ namespace XPressEntry
             set
             {
                 string strKey = FixMethodName(System.Reflection.MethodBase.GetCurrentMethod().Name);
-                SetChanged(strKey, (object)value, (object)this._iPagination);
+                SetChanged(strKey, value, this._iPagination);
                 _iPagination = value;
             }
         }
@@ -179,7 +179,7 @@ namespace XPressEntry
             set
             {
                 string strKey = FixMethodName(System.Reflection.MethodBase.GetCurrentMethod().Name);
-                SetChanged(strKey, (object)value, (object)this._bUseExpirationDTP);
+                SetChanged(strKey, value, this._bUseExpirationDTP);
                 _bUseExpirationDTP = value;
             }
         }
@@ -194,7 +194,7 @@ namespace XPressEntry
             set
             {
                 string strKey = FixMethodName(System.Reflection.MethodBase.GetCurrentMethod().Name);
-                SetChanged(strKey, (object)value, (object)this._iLogLevelDataManager);
+                SetChanged(strKey, value, this._iLogLevelDataManager);
                 _iLogLevelDataManager = value;
             }
         }
@@ -209,7 +209,7 @@ namespace XPressEntry
             set
             {
                 string strKey = FixMethodName(System.Reflection.MethodBase.GetCurrentMethod().Name);
-                SetChanged(strKey, (object)value, (object)this._iLogLevelDesktop);
+                SetChanged(strKey, value, this._iLogLevelDesktop);
                 _iLogLevelDesktop = value;
             }
         }
@@ -224,7 +224,7 @@ namespace XPressEntry
             set
             {
                 string strKey = FixMethodName(System.Reflection.MethodBase.GetCurrentMethod().Name);
-                SetChanged(strKey, (object)value, (object)this._iLogLevelRFID);
+                SetChanged(strKey, value, this._iLogLevelRFID);
                 _iLogLevelRFID = value;
             }
         }
@@ -239,7 +239,7 @@ namespace XPressEntry
             set
             {
                 string strKey = FixMethodName(System.Reflection.MethodBase.GetCurrentMethod().Name);
-                SetChanged(strKey, (object)value, (object)this._iLogLevelService);
+                SetChanged(strKey, value, this._iLogLevelService);
                 _iLogLevelService = value;
             }
         }
@@ -254,7 +254,7 @@ namespace XPressEntry
             set
             {
                 string strKey = FixMethodName(System.Reflection.MethodBase.GetCurrentMethod().Name);
-                SetChanged(strKey, (object)value, (object)this._iLogLevelHandheld);
+                SetChanged(strKey, value, this._iLogLevelHandheld);
                 _iLogLevelHandheld = value;
             }
         }
@@ -269,7 +269,7 @@ namespace XPressEntry
             set
             {
                 string strKey = FixMethodName(System.Reflection.MethodBase.GetCurrentMethod().Name);
-                SetChanged(strKey, (object)value, (object)this._lastXPEActivity);
+                SetChanged(strKey, value, this._lastXPEActivity);
                 _lastXPEActivity = value;
             }
         }
@@ -284,7 +284,7 @@ namespace XPressEntry
             set
             {
                 string strKey = FixMethodName(System.Reflection.MethodBase.GetCurrentMethod().Name);
-                SetChanged(strKey, (object)value, (object)this._syncDataManagerActivities);
+                SetChanged(strKey, value, this._syncDataManagerActivities);
                 _syncDataManagerActivities = value;
             }
         }
@@ -299,7 +299,7 @@ namespace XPressEntry
             set
             {
                 string strKey = FixMethodName(System.Reflection.MethodBase.GetCurrentMethod().Name);
-                SetChanged(strKey, (object)value, (object)this._updateUserCurrentZoneOnVerify);
+                SetChanged(strKey, value, this._updateUserCurrentZoneOnVerify);
                 _updateUserCurrentZoneOnVerify = value;
             }
         }
@@ -314,7 +314,7 @@ namespace XPressEntry
             set
             {
                 string strKey = FixMethodName(System.Reflection.MethodBase.GetCurrentMethod().Name);
-                SetChanged(strKey, (object)value, (object)this._exitUserAfterTime);
+                SetChanged(strKey, value, this._exitUserAfterTime);
                 _exitUserAfterTime = value;
             }
         }
@@ -329,7 +329,7 @@ namespace XPressEntry
             set
             {
                 string strKey = FixMethodName(System.Reflection.MethodBase.GetCurrentMethod().Name);
-                SetChanged(strKey, (object)value, (object)this._autoExitWithoutBadgeActivity);
+                SetChanged(strKey, value, this._autoExitWithoutBadgeActivity);
                 _autoExitWithoutBadgeActivity = value;
             }
         }
@@ -344,7 +344,7 @@ namespace XPressEntry
             set
             {
                 string strKey = FixMethodName(System.Reflection.MethodBase.GetCurrentMethod().Name);
-                SetChanged(strKey, (object)value, (object)this._autoExitBadgeTypeIDs);
+                SetChanged(strKey, value, this._autoExitBadgeTypeIDs);
                 _autoExitBadgeTypeIDs = value;
             }
         }
@@ -359,7 +359,7 @@ namespace XPressEntry
             set
             {
                 string strKey = FixMethodName(System.Reflection.MethodBase.GetCurrentMethod().Name);
-                SetChanged(strKey, (object)value, (object)this._mainAppFunction);
+                SetChanged(strKey, value, this._mainAppFunction);
                 _mainAppFunction = value;
             }
         }
@@ -374,7 +374,7 @@ namespace XPressEntry
             set
             {
                 string strKey = FixMethodName(System.Reflection.MethodBase.GetCurrentMethod().Name);
-                SetChanged(strKey, (object)value, (object)this._requireAdminToAddEdit);
+                SetChanged(strKey, value, this._requireAdminToAddEdit);
                 _requireAdminToAddEdit = value;
             }
         }
@@ -389,7 +389,7 @@ namespace XPressEntry
             set
             {
                 string strKey = FixMethodName(System.Reflection.MethodBase.GetCurrentMethod().Name);
-                SetChanged(strKey, (object)value, (object)this._oDSServer);
+                SetChanged(strKey, value, this._oDSServer);
                 _oDSServer = value;
             }
         }
