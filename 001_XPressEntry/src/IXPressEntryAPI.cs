@@ -7,8 +7,8 @@ namespace XPressEntry
     // instead of a database. Nothing in this project implements it. sErr carries the error text.
     public interface IXPressEntryAPI
     {
-        // Fills m.query_result_value from m.query_sql.
-        bool GetMapViewSummary(ref MapViewSummaryData m, ref string sErr);
+        // Fills summary.query_result_value from summary.query_sql.
+        bool GetMapViewSummary(ref MapViewSummaryData summary, ref string sErr);
 
         List<MapViewSummaryData> GetMapViewSummaries(int iMapViewID, ref string sErr);
 
