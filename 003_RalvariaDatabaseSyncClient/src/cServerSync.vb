@@ -440,13 +440,13 @@ Public Class cServerSync
 
                 Dim bListEmply = m_db.ExecuteScalarQuery("Select COUNT(id) from " & sList & " LIMIT 1", "", DBConn, dbTransaction, sErr) <= 0
 
-                Dim bDeleteBeforeUpdate As Hashtable = Nothing
+                Dim htPicturePaths As Hashtable = Nothing
                 If sList = "users" Or sList = "items" Or sList = "catalog_items" Or sList = "maps" Then
-                    bDeleteBeforeUpdate = New Hashtable
+                    htPicturePaths = New Hashtable
                 End If
-                Dim bListUpdated As Boolean = UpdateDatabaseFromCSVFile(sFilename, sList, bListEmply, sAdditionalInfo, iRecordsChanged, DBConn, dbTransaction, sCount, m_bListsAreUpdating, lstInserted, lstUpdated, lstRemoved, m_db, bDeleteBeforeUpdate)
-                If bDeleteBeforeUpdate IsNot Nothing Then
-                    SavePicturesFromList(sList, sDir, DBConn, dbTransaction, bDeleteBeforeUpdate, m_db, sErr)
+                Dim bListUpdated As Boolean = UpdateDatabaseFromCSVFile(sFilename, sList, bListEmply, sAdditionalInfo, iRecordsChanged, DBConn, dbTransaction, sCount, m_bListsAreUpdating, lstInserted, lstUpdated, lstRemoved, m_db, htPicturePaths)
+                If htPicturePaths IsNot Nothing Then
+                    SavePicturesFromList(sList, sDir, DBConn, dbTransaction, htPicturePaths, m_db, sErr)
                 End If
 
                 If m_bListsAreUpdating Then
@@ -653,10 +653,10 @@ Public Class cServerSync
         Dim s As String()
         Dim sLine As String
 
-        Dim oUpdateCommand As Common.DbCommand = Nothing
-        If oUpdateCommand Is Nothing Then
-            oUpdateCommand = db.NewDbCommand("SELECT id from " & sList & " WHERE id=@id", conn, trans)
-            oUpdateCommand.Parameters.Add(db.NewDbParameter("id", DbType.Int32, Nothing))
+        Dim oSelectIDCommand As Common.DbCommand = Nothing
+        If oSelectIDCommand Is Nothing Then
+            oSelectIDCommand = db.NewDbCommand("SELECT id from " & sList & " WHERE id=@id", conn, trans)
+            oSelectIDCommand.Parameters.Add(db.NewDbParameter("id", DbType.Int32, Nothing))
         End If
 
         Dim oDeleteCommand As Data.Common.DbCommand = Nothing
@@ -721,9 +721,9 @@ Public Class cServerSync
                             Dim sID As String = ""
                             Dim iResult As Integer = -1
                             If Not bEmptyDB Then
-                                oUpdateCommand.Transaction = trans
-                                oUpdateCommand.Parameters(0).Value = s(iIDIndex)
-                                iResult = oUpdateCommand.ExecuteScalar
+                                oSelectIDCommand.Transaction = trans
+                                oSelectIDCommand.Parameters(0).Value = s(iIDIndex)
+                                iResult = oSelectIDCommand.ExecuteScalar
                                 If iResult > 0 Then
                                     sID = s(iIDIndex)
                                 End If
@@ -789,8 +789,8 @@ Public Class cServerSync
                 tr.Close()
                 Call tr.Dispose()
             End If
-            If oUpdateCommand IsNot Nothing Then
-                Call oUpdateCommand.Dispose() : oUpdateCommand = Nothing
+            If oSelectIDCommand IsNot Nothing Then
+                Call oSelectIDCommand.Dispose() : oSelectIDCommand = Nothing
             End If
 
 
@@ -979,7 +979,7 @@ Public Class cServerSync
     Private Function BuildInsertCommand(ByVal sTableName As String, ByRef conn As Common.DbConnection, ByVal trans As Common.DbTransaction, db As cDb) As clsParamsAndSQL
         Dim sCommandText As String = ""
 
-        Dim es As New clsParamsAndSQL
+        Dim clsParams As New clsParamsAndSQL
         Dim reader As Common.DbDataReader = Nothing
         Dim oCommand = db.NewDbCommand("SELECT TOP 1 * FROM " & sTableName, conn, trans)
         Try
@@ -989,24 +989,24 @@ Public Class cServerSync
             Dim sColumnList As String = ""
             For k As Integer = 0 To reader.FieldCount - 1
                 sColumnList = sColumnList & reader.GetName(k) & ","
-                es.lParams.Add(New KeyValuePair(Of String, DbType)("@" & reader.GetName(k), TypeConvertor.ToDbType(reader.GetFieldType(k))))
+                clsParams.lParams.Add(New KeyValuePair(Of String, DbType)("@" & reader.GetName(k), TypeConvertor.ToDbType(reader.GetFieldType(k))))
             Next
             sColumnList = sColumnList.TrimEnd(",")
             sCommandText = sCommandText & sColumnList & ") VALUES (@" & sColumnList.Replace(",", ",@") & ")"
-            es.sCommandText = sCommandText
+            clsParams.sCommandText = sCommandText
         Catch ex As Exception
             RaiseEvent SyncMessage("Failed to Build Insert Command: " & ex.Message, LOG_LEVEL.SYNC)
         Finally
             reader.Close()
         End Try
 
-        Return es
+        Return clsParams
     End Function
 
     Private Function BuildUpdateCommandUsingDbSchema(ByVal sTableName As String, ByVal conn As Common.DbConnection, ByVal trans As Common.DbTransaction, db As cDb) As clsParamsAndSQL
         Dim sCommandText As String = ""
 
-        Dim es As New clsParamsAndSQL
+        Dim clsParams As New clsParamsAndSQL
         Dim reader As Common.DbDataReader = Nothing
 
         Dim oCommand = db.NewDbCommand("SELECT TOP 1 * FROM " & sTableName, conn, trans)
@@ -1017,19 +1017,19 @@ Public Class cServerSync
 
             For k As Integer = 0 To reader.FieldCount - 1
                 If reader.GetName(k) <> "id" Then sCommandText = sCommandText & reader.GetName(k) & "=@" & reader.GetName(k) & ","
-                es.lParams.Add(New KeyValuePair(Of String, DbType)("@" & reader.GetName(k), TypeConvertor.ToDbType(reader.GetFieldType(k))))
+                clsParams.lParams.Add(New KeyValuePair(Of String, DbType)("@" & reader.GetName(k), TypeConvertor.ToDbType(reader.GetFieldType(k))))
             Next
             sCommandText = sCommandText.TrimEnd(",")
 
             sCommandText = sCommandText & " WHERE id=@id"
-            es.sCommandText = sCommandText
+            clsParams.sCommandText = sCommandText
         Catch ex As Exception
 
         Finally
             reader.Close()
         End Try
 
-        Return es
+        Return clsParams
     End Function
 #End Region
 
