@@ -1099,8 +1099,7 @@ Public Class cServerSync
                     s &= "&reader_id=" & m_iReaderID
                     AddCredential("", s)
 
-                    Dim result2 = Await modDatabaseSync.g_HttpClient.HttpPost(BuildBaseURL() & "/activities", s, True)
-                    sResult = result2
+                    sResult = Await modDatabaseSync.g_HttpClient.HttpPost(BuildBaseURL() & "/activities", s, True)
                     If InStr(sResult.ToLower, "success", CompareMethod.Text) >= 1 Then
                         RemoveSentItemsFromQueue(sIDs)
                         RaiseEvent SyncMessage("Successfull Posted Activities to Server", LOG_LEVEL.SYNC)
