@@ -1055,7 +1055,7 @@ Public Class cServerSync
                 m_bListsAreUpdating = False
                 m_bLastUpdateListsResult = False
                 m_bStartUpdatingLists = False
-                Thread.Sleep(TRANSACTION_SIZE)
+                Thread.Sleep(1000)
                 Continue Do
             End If
 
@@ -1193,7 +1193,7 @@ Public Class cServerSync
                 If more_activity_data <> "" AndAlso more_activity_data <> "0" Then
                     If sErr <> "" Then sErr &= vbNewLine
                     sErr &= " Server Records to Process: " & more_activity_data
-                    Thread.Sleep(TRANSACTION_SIZE)
+                    Thread.Sleep(1000)
                     rt.bMoreData = True
                 End If
                 RaiseEvent SyncMessage(sErr, LOG_LEVEL.SYNC)
@@ -1226,7 +1226,7 @@ Public Class cServerSync
 
                 'Something went wrong.
                 If rt.bResult = False Then
-                    System.Threading.Thread.Sleep(TRANSACTION_SIZE)
+                    System.Threading.Thread.Sleep(1000)
                 End If
             Catch ex As Exception
                 sErr = ex.Message
