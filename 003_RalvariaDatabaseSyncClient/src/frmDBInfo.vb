@@ -236,14 +236,14 @@ Public Class frmDBInfo
       ' A 3-second timeout makes an unreachable server fail fast instead of freezing the dialog.
       Dim db As cDb = New cDb(sConn & ";Connection Timeout=3", "System.Data.SqlClient")
 
-      Dim sWhere As String = ""
+      Dim sErr As String = ""
 
       ' The system databases are excluded from the list.
-      Dim dt As DataTable = db.GetDataTableBySQL("select * from sys.databases WHERE name NOT IN ('master', 'tempdb', 'model', 'msdb') ORDER BY NAME;", Nothing, Nothing, sWhere)
+      Dim dt As DataTable = db.GetDataTableBySQL("select * from sys.databases WHERE name NOT IN ('master', 'tempdb', 'model', 'msdb') ORDER BY NAME;", Nothing, Nothing, sErr)
 
-      ' On failure the call leaves its message in sWhere, and that message is shown.
+      ' On failure the call leaves its message in sErr, and that message is shown.
       If (dt Is Nothing) Then
-         ShowError(sWhere)
+         ShowError(sErr)
          Exit Sub
       End If
 
@@ -490,7 +490,7 @@ Public Class frmDBInfo
         Me.txtDbConnectionString.Text = BuildSQLServerConnectionString(Me.txtServerName.Text, Me.txtServerInstance.Text, Me.txtServerPort.Text, s, (Me.cboAuthentication.SelectedIndex = 0), Me.txtUsername.Text, Me.txtPassword.Text)
     End Sub
 
-    Private Sub btnUseSQLServer_Click(sender As Object, e As EventArgs) Handles btnLoadServerDatabases.Click
+    Private Sub btnLoadServerDatabases_Click(sender As Object, e As EventArgs) Handles btnLoadServerDatabases.Click
 
         SetSQLServerConnString()
         ' An empty name means no entry is reselected after the reload.
