@@ -66,12 +66,12 @@ Public Module modVersions
         Dim sErr As String = ""
         ' Runs on the caller's connection and transaction so the count sees uncommitted rows from
         ' that same transaction.
-        Dim iRowId As Integer = db.ExecuteScalarQuery("SELECT Count(*) from versions where name = '" & Replace(sList, "'", "''") & "'", "", conn, trans, sErr)
+        Dim iRowCount As Integer = db.ExecuteScalarQuery("SELECT Count(*) from versions where name = '" & Replace(sList, "'", "''") & "'", "", conn, trans, sErr)
         sDownloadedVersion = sDownloadedVersion.Trim()
         sDownloadedVersion = sDownloadedVersion.Trim(ControlChars.CrLf)
         ' Count, then update or insert, keeps one row per name. Errors are collected into a local
         ' sErr and never returned.
-        If (iRowId > 0) Then
+        If (iRowCount > 0) Then
             'Update Existing Version Table
             db.ExecuteNonQuery("UPDATE versions set version = '" & Replace(sDownloadedVersion, "'", "''") & "' WHERE name='" & Replace(sList, "'", "''") & "'", sErr, conn, trans)
         Else
