@@ -119,9 +119,8 @@ Public MustInherit Class cSyncDB
                 sErr = "Failed to open Database:  " & ex.Message
             Finally
                 If Not cDBConn Is Nothing Then
-                    ' State 0 is ConnectionState.Closed, so only an opened connection is closed
-                    ' here.
-                    If Not cDBConn.State = 0 Then
+                    ' Only an opened connection is closed here.
+                    If Not cDBConn.State = ConnectionState.Closed Then
                         cDBConn.Close()
                     End If
                     cDBConn.Dispose()
