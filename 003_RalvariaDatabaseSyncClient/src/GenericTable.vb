@@ -92,7 +92,7 @@ Public MustInherit Class GenericTable
                         Case "DBTypeString"
                             ' Size falls back to 255 only when the marker has no named arguments;
                             ' for example, iSize:=55 yields "[name] VARCHAR(55),".
-                            sFieldList &= "[" & fi.Name & "]" & " " & "VARCHAR" & "(" & GetAttValue(cAttrib, "iSize", CStr(255)) & "),"
+                            sFieldList &= "[" & fi.Name & "]" & " " & "VARCHAR" & "(" & GetAttValue(cAttrib, "iSize", "255") & "),"
                         Case "DBTypeText"
                             sFieldList &= "[" & fi.Name & "]" & " " & "TEXT" & ","
                         Case "DBTypeImage"
