@@ -824,9 +824,8 @@ Public Class cServerSync
 
 
                         Dim b64Bytes = Convert.FromBase64String(itemValue)
-                        Dim s = System.Text.Encoding.UTF8.GetString(b64Bytes, 0, b64Bytes.Length)
 
-                        p.Value = s
+                        p.Value = System.Text.Encoding.UTF8.GetString(b64Bytes, 0, b64Bytes.Length)
                     End If
                 Catch ex As Exception
                     p.Value = DBNull.Value

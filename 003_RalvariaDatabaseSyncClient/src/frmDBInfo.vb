@@ -195,8 +195,7 @@ Public Class frmDBInfo
                End If
 
                If lstDBNames.SelectedIndex >= 0 Then
-                  Dim sDB$ = CStr(Me.lstDBNames.Items(Me.lstDBNames.SelectedIndex))
-                  sDBName = sDB
+                  sDBName = CStr(Me.lstDBNames.Items(Me.lstDBNames.SelectedIndex))
                   txtDatabaseName.Text = sDBName
                End If
             Else
