@@ -492,15 +492,14 @@ Public Class MapInformation
                         For Each mapPointName As MapPointNames In Me.lstMapPointNames
                             Dim location As PointF = ConvertPointToZoomed(mapPointName.point)
                             If IsPointInPictureBox(location, thisMap) Then
-                                ' irectdiameter holds half the diameter, which is 12 for the
-                                ' default 25.
-                                Dim irectdiameter As Integer = mapPointName.diameter \ 2 ' Use integer division
+                                ' The radius is half the diameter, 12 for the default 25.
+                                Dim iRadius As Integer = mapPointName.diameter \ 2 ' Use integer division
                                 If location.X <> 0 AndAlso location.Y <> 0 Then
                                     'draw black border
                                     Using bgBrush As New SolidBrush(mapPointName.nameBgColor)
-                                        g.FillEllipse(bgBrush, location.X - irectdiameter, location.Y - irectdiameter, mapPointName.diameter, mapPointName.diameter)
+                                        g.FillEllipse(bgBrush, location.X - iRadius, location.Y - iRadius, mapPointName.diameter, mapPointName.diameter)
                                     End Using
-                                    g.DrawEllipse(If(mapPointName.Blink, limeGreenBorderPen, blackBorderPen), location.X - irectdiameter, location.Y - irectdiameter, mapPointName.diameter, mapPointName.diameter)
+                                    g.DrawEllipse(If(mapPointName.Blink, limeGreenBorderPen, blackBorderPen), location.X - iRadius, location.Y - iRadius, mapPointName.diameter, mapPointName.diameter)
                                 End If
                                 Dim sf As New StringFormat
                                 sf.LineAlignment = StringAlignment.Near
@@ -512,16 +511,16 @@ Public Class MapInformation
                                 ' when it would pass the right edge, below when there is no room
                                 ' above, and above when there is no room below. The horizontal
                                 ' checks come first.
-                                If location.X + irectdiameter + textSize.Width > thisMap.Width Then
-                                    g.DrawString(mapPointName.Name, nameFont, nameTextBrush, location.X - irectdiameter - textSize.Width - 2, location.Y - irectdiameter)
-                                ElseIf location.X - irectdiameter - textSize.Width < 0 Then
-                                    g.DrawString(mapPointName.Name, nameFont, nameTextBrush, location.X + irectdiameter + 2, location.Y - irectdiameter)
-                                ElseIf location.Y - irectdiameter - textSize.Height < 0 Then
-                                    g.DrawString(mapPointName.Name, nameFont, nameTextBrush, location.X - textSize.Width / 2, location.Y + irectdiameter + 2)
-                                ElseIf location.Y + irectdiameter + textSize.Height > thisMap.Height Then
-                                    g.DrawString(mapPointName.Name, nameFont, nameTextBrush, location.X - textSize.Width / 2, location.Y - irectdiameter - textSize.Height - 2)
+                                If location.X + iRadius + textSize.Width > thisMap.Width Then
+                                    g.DrawString(mapPointName.Name, nameFont, nameTextBrush, location.X - iRadius - textSize.Width - 2, location.Y - iRadius)
+                                ElseIf location.X - iRadius - textSize.Width < 0 Then
+                                    g.DrawString(mapPointName.Name, nameFont, nameTextBrush, location.X + iRadius + 2, location.Y - iRadius)
+                                ElseIf location.Y - iRadius - textSize.Height < 0 Then
+                                    g.DrawString(mapPointName.Name, nameFont, nameTextBrush, location.X - textSize.Width / 2, location.Y + iRadius + 2)
+                                ElseIf location.Y + iRadius + textSize.Height > thisMap.Height Then
+                                    g.DrawString(mapPointName.Name, nameFont, nameTextBrush, location.X - textSize.Width / 2, location.Y - iRadius - textSize.Height - 2)
                                 Else
-                                    g.DrawString(mapPointName.Name, nameFont, nameTextBrush, location.X + irectdiameter, location.Y - irectdiameter)
+                                    g.DrawString(mapPointName.Name, nameFont, nameTextBrush, location.X + iRadius, location.Y - iRadius)
                                 End If
                                 nameTextBrush.Dispose()
                                 sf.Dispose()
