@@ -16,8 +16,8 @@ Public Module modMapUtils
     Public m_sImageFilter As String = "All Image Formats (*.png;*.bmp;*.jpg;*.jpeg;*.gif;*.tif)|*.png;*.bmp;*.jpg;*.jpeg;*.gif;*.tif|Bitmaps (*.bmp)|*.bmp|GIFs (*.gif)|*.gif|JPEGs (*.jpg)|*.jpg;*.jpeg|TIFs (*.tif)|*.tif"
 
     Public Function getGeoCoordinateFromMapPoint(targetPoint As PointF, ref1 As ReferencePoint, ref2 As ReferencePoint, ref3 As ReferencePoint) As GeoCoordinate
-        Dim mapLatLong = getTransformFromRefPoints(ref1, ref2, ref3)
-        Return ApplyAffineTransform(mapLatLong, targetPoint)
+        Dim transform = getTransformFromRefPoints(ref1, ref2, ref3)
+        Return ApplyAffineTransform(transform, targetPoint)
     End Function
 
     Public Function getTransformFromRefPoints(ref1 As ReferencePoint, ref2 As ReferencePoint, ref3 As ReferencePoint) As (Double, Double, Double, Double, Double, Double)
@@ -40,12 +40,12 @@ Public Module modMapUtils
         Dim pixelDiffY As Integer = refPoint2.Y - refPoint1.Y
 
         ' Calculate the ratio of the target's pixel offset to the pixel difference
-        Dim pixelToLatitudeRatio As Double = (targetPoint.X - refPoint1.X) / pixelDiffX
-        Dim pixelToLongitudeRatio As Double = (targetPoint.Y - refPoint1.Y) / pixelDiffY
+        Dim pixelToLongitudeRatio As Double = (targetPoint.X - refPoint1.X) / pixelDiffX
+        Dim pixelToLatitudeRatio As Double = (targetPoint.Y - refPoint1.Y) / pixelDiffY
 
         ' Calculate the GPS coordinates for the target point
-        Dim targetLatitude As Double = refGeoCoordinate1.Latitude + pixelToLongitudeRatio * (refGeoCoordinate2.Latitude - refGeoCoordinate1.Latitude)
-        Dim targetLongitude As Double = refGeoCoordinate1.Longitude + pixelToLatitudeRatio * (refGeoCoordinate2.Longitude - refGeoCoordinate1.Longitude)
+        Dim targetLatitude As Double = refGeoCoordinate1.Latitude + pixelToLatitudeRatio * (refGeoCoordinate2.Latitude - refGeoCoordinate1.Latitude)
+        Dim targetLongitude As Double = refGeoCoordinate1.Longitude + pixelToLongitudeRatio * (refGeoCoordinate2.Longitude - refGeoCoordinate1.Longitude)
 
         Return New GeoCoordinate(targetLatitude, targetLongitude)
     End Function
