@@ -199,8 +199,8 @@ Public Class XPEAPIAndDatabaseInterface
             End If
         Else
             ' The API path excludes objects with deleted_at set.
-            Dim onTo As List(Of BaseData) = m_api.FindDataObjects(modXPEModelDataTypes.ApplicationDataTypes.MapViewObject, "deleted_at IS NULl and map_view_id=" & iMapViewID, 0, 0, "", sErr)
-            For Each obj As BaseData In onTo
+            Dim lstObjects As List(Of BaseData) = m_api.FindDataObjects(modXPEModelDataTypes.ApplicationDataTypes.MapViewObject, "deleted_at IS NULl and map_view_id=" & iMapViewID, 0, 0, "", sErr)
+            For Each obj As BaseData In lstObjects
                 mvol.Add(CType(obj, MapViewObjectData))
             Next
 
@@ -265,7 +265,7 @@ Public Class XPEAPIAndDatabaseInterface
 
         Dim sErr As String = ""
         Dim tt As Type = GetType(T)
-        Dim met As BaseData = Nothing
+        Dim rec As BaseData = Nothing
         Dim sSQL As String = ""
         Dim pt As ParentTable = Attribute.GetCustomAttribute(tt, GetType(ParentTable))
         If pt IsNot Nothing Then
@@ -284,17 +284,17 @@ Public Class XPEAPIAndDatabaseInterface
             If Not bUseAPI Then
                 dt = m_db.GetDataTableBySQL("SELECT * from " & sSQL & " where id=" & iID, Nothing, Nothing, "")
                 If dt IsNot Nothing AndAlso dt.Rows.Count > 0 Then
-                    met = Activator.CreateInstance(tt, (dt.Rows(0)))
+                    rec = Activator.CreateInstance(tt, (dt.Rows(0)))
                 End If
             Else
-                met = m_api.GetDataObject(appt, iID, sErr)
+                rec = m_api.GetDataObject(appt, iID, sErr)
             End If
         Catch E As Exception
-            met = Nothing
+            rec = Nothing
 
         End Try
 
-        Return met
+        Return rec
 
     End Function
 
@@ -319,7 +319,7 @@ Public Class XPEAPIAndDatabaseInterface
                 Dim ulz As UserLastZoneData = GetRecord(Of UserLastZoneData)(i, "users_last_zone")
                 UpdateUserZone(ulz)
             ElseIf sList = "map_views" Then
-                Dim ulz As MapViewData = GetRecord(Of MapViewData)(i)
+                Dim mv As MapViewData = GetRecord(Of MapViewData)(i)
                 Dim b As Boolean = False
                 For Each m As MapViewData In lstMapViewData
                     If m.id = i Then
@@ -327,7 +327,7 @@ Public Class XPEAPIAndDatabaseInterface
                         Exit For
                     End If
                 Next
-                If b = False AndAlso ulz IsNot Nothing Then lstMapViewData.Add(ulz)
+                If b = False AndAlso mv IsNot Nothing Then lstMapViewData.Add(mv)
             End If
         Next
 
@@ -346,16 +346,16 @@ Public Class XPEAPIAndDatabaseInterface
                 UpdateUserZone(ulz)
             ElseIf sList = "map_views" Then
                 Dim b As Boolean = False
-                Dim ulz As MapViewData = GetRecord(Of MapViewData)(i)
-                If ulz Is Nothing Then Continue For
+                Dim mv As MapViewData = GetRecord(Of MapViewData)(i)
+                If mv Is Nothing Then Continue For
                 For x As Integer = 0 To lstMapViewData.Count - 1
                     If lstMapViewData(x).id = i Then
-                        lstMapViewData(x) = ulz
+                        lstMapViewData(x) = mv
                         b = True
                         Exit For
                     End If
                 Next
-                If b = False Then lstMapViewData.Add(ulz)
+                If b = False Then lstMapViewData.Add(mv)
 
             End If
         Next
