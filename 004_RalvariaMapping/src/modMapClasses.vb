@@ -343,9 +343,9 @@ Public Class MapInformation
 
                         Dim ptRefPointZoomedLocation As New PointF
 
-                        ' Only keys below 3 other than -1 are drawn, each in the color looked up
-                        ' by its key. An X or Y of -1 marks an unset point.
-                        If kvp.Key <> -1 AndAlso kvp.Key < 3 AndAlso Me.refPoints.ContainsKey(kvp.Key) Then
+                        ' Only keys below MAX_REFERENCE_POINTS other than -1 are drawn, each in
+                        ' the color looked up by its key. An X or Y of -1 marks an unset point.
+                        If kvp.Key <> -1 AndAlso kvp.Key < MAX_REFERENCE_POINTS AndAlso Me.refPoints.ContainsKey(kvp.Key) Then
 
                             'reference position points work
                             Dim ptRefPointLocation As PointF = Me.refPoints(kvp.Key).point
