@@ -214,10 +214,8 @@ Public Class frmMapViewsDataView
 		For Each obj As MusterReaderDisplayObject In olvMusterReaders.Objects
 			Dim rdr As ReaderData = obj.reader
 
-			Dim granted_scan_count As Integer = m_sharedAPI.GetMusterScanCountForReader(rdr)
-			obj.granted_scan_count = granted_scan_count
-			Dim rejected_count As Integer = m_sharedAPI.GetMusterScanRejectCountForReader(rdr)
-			obj.rejected_count = rejected_count
+			obj.granted_scan_count = m_sharedAPI.GetMusterScanCountForReader(rdr)
+			obj.rejected_count = m_sharedAPI.GetMusterScanRejectCountForReader(rdr)
 		Next
 		olvMusterReaders.Refresh()
 		olvZones.Refresh()

@@ -190,8 +190,7 @@ Public Class MapInformation
             screenPoints.Add(Me.mapRefPointsDictionary(key).point)
             geoPoints.Add(Me.mapRefPointsDictionary(key).GetGeoPoint)
         Next
-        Dim screenArray() As PointF = screenPoints.ToArray
-        Return modMapUtils.getMapPointFromGeoCoordinate(geoPoints.ToArray, screenArray, New PointF(latitude, longitude))
+        Return modMapUtils.getMapPointFromGeoCoordinate(geoPoints.ToArray, screenPoints.ToArray, New PointF(latitude, longitude))
     End Function
 
     ''' <summary>
