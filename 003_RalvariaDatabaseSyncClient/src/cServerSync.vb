@@ -463,9 +463,7 @@ Public Class cServerSync
                     SetTableVersion(sList, sDownloadVersion, m_db, DBConn, dbTransaction)
                     bVersionsUpdated = True
                     bResult = True
-                    If bResult Then
-                        dbTransaction.Commit()
-                    End If
+                    dbTransaction.Commit()
                     If (sList = "reader_profiles") OrElse ((sList = "readers") AndAlso iRecordsChanged > 0) Then
                         If m_iReaderID > 0 Then
                             Dim bDownloadedProfile As Boolean = LoadReaderProfileFromDB(m_db, m_settings, Nothing, Nothing, sErr)
